@@ -389,7 +389,7 @@ Public Module FileLib
 
         Try
             Dim WdCard As String
-            WdCard = WildCard.ToUpper()
+            WdCard = WildCard
 
             Count = System.IO.Directory.GetFiles(FolderName, WdCard).Length
 

@@ -12,9 +12,9 @@ module MainProc
         Dim Fields() As String
         Dim infile, outfile As Integer
 
-        mystring = StringLib.DelStrLast(FileLib.AppPath, "\")
-        ' Keeps the path up to and including its last backslash, so log is a folder ending in "\".
-        log = Left(mystring, InStrRev(mystring, "\"))
+        mystring = StringLib.DelStrLast(FileLib.AppPath, IO.Path.DirectorySeparatorChar)
+        ' Keeps the path up to and including its last separator, so log is a folder ending in one.
+        log = Left(mystring, InStrRev(mystring, IO.Path.DirectorySeparatorChar))
         ReDim Datas(1)
         ' Datas is filled from index 1 and MNT receives the count; MNT is reused below as a group
         ' size.
@@ -34,10 +34,10 @@ module MainProc
             Exit Sub
         End If
 
-        ' Upper-casing makes the ".DAT" replace match whatever the file's case. The report goes
+        ' The ".DAT" replace ignores case, so it matches whatever the file's case. The report goes
         ' beside the input with a .TXT extension.
-        infn = UCase(Datas(i))
-        outfn = Replace(infn, ".DAT", ".TXT")
+        infn = Datas(i)
+        outfn = Replace(infn, ".DAT", ".TXT", Compare:=CompareMethod.Text)
         infile = FreeFile()
         FileOpen(infile, infn, OpenMode.Input)
         outfile = FreeFile()
