@@ -1064,7 +1064,7 @@ Module MathLib
       ' i(1..m) is a non-decreasing list of chosen values. Each row of cr holds the count of each
       ' value 1..n, and those counts sum to m.
       ReDim cr(nr, n) : ReDim i(m) : For j = 1 To m : i(j) = 0 : Next j
-      ReDim s(n) : For j = 1 To n : s(j) = Min(n, mx(j)) : Next j
+      ReDim s(n) : For j = 1 To n : s(j) = Min(m, mx(j)) : Next j
 
       nr = 0 : j = 1
       Do
@@ -1077,10 +1077,10 @@ Module MathLib
             ' Positions j..m take the smallest values the limits s allow.
             For d = j To m
                nz += 1
-               If (nz > s(k)) Then
+               Do While (nz > s(k))
                   k += 1 : If (k > n) Then l = False : Exit For
                   nz = 1
-               End If
+               Loop
                i(d) = k
             Next d
 
@@ -1232,7 +1232,7 @@ Module MathLib
       If (m < 1) Then Return 1
 
       'Define limits for current combination
-      ReDim s(n) : For i = 1 To n : s(i) = Min(n, mx(i)) : Next i
+      ReDim s(n) : For i = 1 To n : s(i) = Min(m, mx(i)) : Next i
 
       'Initial step
       ReDim a(m) : ReDim b(m) : mn = s(1)
