@@ -30,20 +30,20 @@ Module ComplexLib
                          ByRef cr As Double, ByRef ci As Double) As Integer
         Dim t As Double
 
-        ' Equal operands give exactly 1 + 0i, and this test runs before the zero-divisor test.
-        If ar = br AndAlso ai = bi Then
-            cr = 1.0
-            ci = 0.0
-            cdiv = 0
-            Exit Function
-        End If
-
         t = br * br + bi * bi
 
         If t = 0.0 Then
             cr = 0.0
             ci = 0.0
             cdiv = -1
+            Exit Function
+        End If
+
+        ' Equal operands give exactly 1 + 0i; this test runs after the zero-divisor test.
+        If ar = br AndAlso ai = bi Then
+            cr = 1.0
+            ci = 0.0
+            cdiv = 0
             Exit Function
         End If
 
