@@ -1252,7 +1252,7 @@ Module StatLib
         'vrs(,) Established
         eps = 0.00000001
         nn = ni - 1
-        ' Only entries with column index at most the row index are filled before ldinv.
+        ' ldinv reads the upper triangle, so each entry is mirrored.
         For i = 2 To ni
             For j = 2 To i
                 n = i - 1
@@ -1270,6 +1270,7 @@ Module StatLib
                     Next l
                     vrs(n, m) = -vrs(n, m)
                 End If
+                vrs(m, n) = vrs(n, m)
             Next j
         Next i
         Call ldinv(vrs, nn, eps, isw)
