@@ -2112,7 +2112,7 @@ Module StatLib
             s2 = s2 + p(j)
         Next j
 
-        If s1 * na < s2 * nb Then
+        If s1 * nb < s2 * na Then
             s = s1
             nm = na
         Else
