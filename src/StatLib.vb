@@ -1871,7 +1871,7 @@ Module StatLib
                 vx(i) = vx(i) + d(i, j) * nx(j)
             Next j
         Next i
-        If vx(1) * nni(1) <= vx(2) * nni(2) Then
+        If vx(1) * nni(2) <= vx(2) * nni(1) Then
             s = vx(1)
             nt = nni(1)
         Else
