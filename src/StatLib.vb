@@ -2858,7 +2858,7 @@ Module StatLib
         Next i
 
         'Kruskal-Wallis Test
-        h = rs / dx * s
+        h = rs / dx * (s - 1)
 
         'Freedom
         ndf = m - 1
