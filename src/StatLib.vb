@@ -2370,7 +2370,7 @@ Module StatLib
         Call fcp(na, nb, sd1, sd2, n1, n2, f, pf)
         Call judgeq(pf, gf)
 
-        If pf <= 0.05 Then
+        If pf > 0.05 Then
 
             'Students' t-test
             Call tcp(na, nb, xm1, xm2, sd1, sd2, n, z, pz)
@@ -2434,7 +2434,7 @@ Module StatLib
 
         'Students' t-test
         eps = 0.0000000001
-        If pf <= 0.05 Then
+        If pf > 0.05 Then
             ' This branch leaves pz one-sided, as tcp returns it.
             Call tcp(na, nb, xm1, xm2, sd1, sd2, n, z, pz)
             Call judgeq(pz, gz)
