@@ -3247,7 +3247,7 @@ Module StatLib
         'Noncentrality Parameter of Noncentral t-distribution (Approximation)
         Dim tp, t2, t3, t4, t5, t6, up, u2m, xn As Double
 
-        Call tpnt(n, alpha, eps, tp)
+        Call tpnt(n, alpha / 2.0, eps, tp)
         t2 = tp * tp
         t3 = t2 * tp
         t4 = t3 * tp
@@ -3284,6 +3284,10 @@ Module StatLib
         c2 = ee * (dl * c1 + h0) / 2.0
         s1 = c1
         s2 = h0 + c2
+        If n < 3 Then
+            s1 = 0.0
+            s2 = h0
+        End If
 
         ' Each pass adds two terms, so n = 9 runs 3 passes; even and odd n finish differently
         ' below.
@@ -3893,7 +3897,7 @@ Module StatLib
         'Percentage Point of t-distribution
         Dim q2 As Double
 
-        q2 = 2.0 * q
+        q2 = 2.0 * Min(q, 1.0 - q)
         Call bpnt(n, 1, q2, eps, t)
         t = Sqrt((1.0 - t) * n / t)
         If q > 0.5 Then
@@ -3997,7 +4001,7 @@ Module StatLib
         Next i
 
         p = d * sum * xx * (1.0 - xx) / aa
-        If x > 0.5 Then
+        If x >= 0.5 Then
             p = 1.0 - p
         End If
         Return ier
