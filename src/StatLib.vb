@@ -3649,7 +3649,7 @@ Module StatLib
         a2 = 2.0 / (9 * n2)
         c2 = 1.0 - a2
         b2 = c2 * c2
-        fv = ((c1 * c2 + up * Sqrt(b1 * a2 + b2 * a1 - a1 * a2 * u2)) / b2 - a2 * u2) ^ 3.0
+        fv = ((c1 * c2 + up * Sqrt(b1 * a2 + b2 * a1 - a1 * a2 * u2)) / (b2 - a2 * u2)) ^ 3.0
         pu = n1 * fv / (n2 + n1 * fv)
 
         n1 = 2 * (n - x + 1)
@@ -3660,7 +3660,7 @@ Module StatLib
         a2 = 2.0 / (9 * n2)
         c2 = 1.0 - a2
         b2 = c2 * c2
-        fv = ((c1 * c2 + up * Sqrt(b1 * a2 + b2 * a1 - a1 * a2 * u2)) / b2 - a2 * u2) ^ 3.0
+        fv = ((c1 * c2 + up * Sqrt(b1 * a2 + b2 * a1 - a1 * a2 * u2)) / (b2 - a2 * u2)) ^ 3.0
         pl = n2 / (n2 + n1 * fv)
     End Sub
 
@@ -3732,7 +3732,7 @@ Module StatLib
         End If
 
         r = rho
-        If h < 0.0 Or v < 0.0 Then
+        If h < 0.0 Xor v < 0.0 Then
             r = -r
         End If
         ha = Abs(h)
