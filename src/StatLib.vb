@@ -3336,21 +3336,35 @@ Module StatLib
     End Sub
 
     ''' <summary>
-    ''' Searches integer m by secant steps for where hgp(nn, m, n, x) crosses alpha, for up to 20
-    ''' steps, and sets pu = m / nn. If no step reaches alpha, mu stays at Fix(x / n * nn).
+    ''' Exact limits for the share of one kind among nn items when x of n drawn are of it: pu is the
+    ''' least m / nn with hgp(nn, m, n, x) &lt;= alpha, and pl is 1 less the same limit for the other
+    ''' kind (n - x of nn - m seen).
     ''' </summary>
     Public Sub hgci(ByVal alpha As Double, ByVal nn As Integer, ByVal n As Integer, ByVal x As Integer, _
                     ByRef p As Double, ByRef pl As Double, ByRef pu As Double)
         'Confidence Interval of Hypergeometric Distribution
+        p = x / n
+        pu = hgci_sub(alpha, nn, n, x) / nn
+        pl = 1.0 - hgci_sub(alpha, nn, n, n - x) / nn
+    End Sub
+
+    ''' <summary>
+    ''' Searches integer m by secant steps, kept inside the bracket lo..hi known so far (else
+    ''' halving it), for the least m where hgp(nn, m, n, x) is at or below alpha, for up to 20
+    ''' steps. If no step reaches alpha, mu stays at Fix(x / n * nn).
+    ''' </summary>
+    Private Function hgci_sub(ByVal alpha As Double, ByVal nn As Integer, ByVal n As Integer, ByVal x As Integer) As Integer
+        'Upper Limit of Hypergeometric Count
         Dim stp, d1, d2 As Double
         Dim it, m1, m2 As Integer
-        Dim m0, mu As Integer
+        Dim m0, mu, lo, hi As Integer
         Dim q1, q2 As Double
 
-        p = x / n
-        m0 = Convert.ToInt32(Fix(p * nn))
+        m0 = Convert.ToInt32(Fix(x / n * nn))
         mu = m0
         m1 = m0
+        lo = 0
+        hi = nn
         For it = 1 To 20
             Call hgp(nn, m1, n, x, q1)
             d1 = q1 - alpha
@@ -3359,31 +3373,25 @@ Module StatLib
             d2 = q2 - alpha
             stp = d2 * (m2 - m1) / (d2 - d1)
 
-            ' Stops as soon as either trial is at or below alpha; if both are, the one nearer
-            ' alpha is taken.
-            If d1 <= 0.0 Or d2 <= 0.0 Then
-                If d1 <= 0.0 And d2 <= 0.0 Then
-                    If Abs(d1) <= Abs(d2) Then
-                        mu = m1
-                        Exit For
-                    End If
-                    mu = m2
-                    Exit For
-                End If
-
-                If d1 <= 0.0 Then
-                    mu = m1
-                Else
-                    mu = m2
-                End If
+            ' Stops where the two trials straddle alpha; otherwise they narrow the bracket.
+            If d1 > 0.0 And d2 <= 0.0 Then
+                mu = m2
                 Exit For
+            ElseIf d1 > 0.0 Then
+                lo = m2
+            Else
+                hi = m1
             End If
 
-            m1 = Convert.ToInt32(Fix(m2 - stp))
+            If m2 - stp >= lo And m2 - stp < hi Then
+                m1 = Convert.ToInt32(Fix(m2 - stp))
+            Else
+                m1 = (lo + hi) \ 2
+            End If
         Next it
 
-        pu = mu / nn
-    End Sub
+        Return mu
+    End Function
 
     ''' <summary>
     ''' Score interval with the finite-population factor (nn - n)/(nn - 1) applied to z^2; needs nn
@@ -3434,7 +3442,7 @@ Module StatLib
         dv = up * up * (nn - n) / (nn - 1)
         xc = x + 0.5
         cen = xc + dv / 2.0
-        wid = Sqrt(dv * (xc * (1.0 - xc / n) - dv / 4.0))
+        wid = Sqrt(dv * (xc * (1.0 - xc / n) + dv / 4.0))
         den = n + dv
         pl = (cen - wid) / den
         pu = (cen + wid) / den
@@ -3468,15 +3476,15 @@ Module StatLib
             mmin = mm
         End If
 
-        If x >= mmin Then
-            q = 1.0
+        If x > mmin Then
+            q = 0.0
             Return 0
         End If
 
         pd = (x - 0.5) / n
         pp = mm / nn
         fpc = (nn - n) / (nn - 1)
-        z = Sqrt(n) * Abs(pd - pp) / Sqrt(pp * (1.0 - pp) * fpc)
+        z = Sqrt(n) * (pp - pd) / Sqrt(pp * (1.0 - pp) * fpc)
         Call nq(z, qn)
         q = 1.0 - qn
         Return 0
@@ -3521,8 +3529,16 @@ Module StatLib
             le = lpfact(nn - mm, n) - lpfact(nn, n)
         Else
             i0 = n + mm - nn + 1
+            xa = nn - n
+            xb = nn - mm
+            xc = i0
             xd = 1.0
-            le = lpfact(mm, nn - n) - lpfact(nn, n)
+            le = lpfact(mm, nn - n) - lpfact(nn, nn - n)
+        End If
+
+        If x < i0 - 1 Then
+            p = 0.0
+            Return 0
         End If
 
         p = Exp(le)
