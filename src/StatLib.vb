@@ -4219,10 +4219,9 @@ Module StatLib
     End Sub
 
     ''' <summary>
-    ''' Lower regularized gamma from the series x^alpha * sum (-x)^k / (k! (alpha + k)) /
-    ''' Gamma(alpha); q is its complement and d the gamma density. For large x the alternating terms
-    ''' grow before shrinking, so precision drops, and ier = 1 if 500 terms do not bring one down to
-    ''' 1e-15.
+    ''' Lower regularized gamma from the series x^alpha e^-x / Gamma(alpha + 1) * sum x^k / ((alpha
+    ''' + 1) ... (alpha + k)), whose terms are all positive; q is its complement and d the gamma
+    ''' density. ier = 1 if 500 terms do not bring one down to 1e-15.
     ''' </summary>
     Public Function igamm(ByVal alpha As Double, ByVal x As Double, ByRef q As Double, ByRef d As Double) As Integer
         'Incomplete Gamma Function
@@ -4232,18 +4231,18 @@ Module StatLib
 
         term = 1.0
         gm = gamma(alpha)
-        s = 1.0 / alpha
+        s = 1.0
         ier = 1
         For i = 1 To 500
-            term = -term * x / i
-            s = s + term / (alpha + i)
+            term = term * x / (alpha + i)
+            s = s + term
             If Abs(term) <= 1.0E-15 Then
                 ier = 0
                 Exit For
             End If
         Next i
 
-        q = 1.0 - x ^ alpha * s / gm
+        q = 1.0 - x ^ alpha * Exp(-x) * s / (alpha * gm)
         d = x ^ (alpha - 1.0) * Exp(-x) / gm
         Return ier
     End Function
