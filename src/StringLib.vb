@@ -70,7 +70,7 @@ Public Module StringLib
             Mask = Mask << 1
         Next i
 
-        Return New String(Bit)
+        Return New String(Bit, 1, Len)
 
     End Function
 
@@ -134,7 +134,7 @@ Public Module StringLib
             Else
                 Return 2
             End If
-        ElseIf i >= 0 AndAlso i <= 255 Then
+        ElseIf (i >= 0 AndAlso i <= 255) OrElse (i >= &HFF61 AndAlso i <= &HFF9F) Then
             Return 1        'ANK
         Else
             Return 2        '全角
@@ -239,7 +239,7 @@ Public Module StringLib
             If Pos + C > Start Then
                 If Ptr = -1 Then
                     Ptr = i
-                    LPos = Pos - Start + 1
+                    LPos = Pos - Start
                 End If
 
                 If LPos + C > ByteLen Then
@@ -292,7 +292,7 @@ Public Module StringLib
                     ' after it.
                     If PChar <> System.Convert.ToChar(13) OrElse WChar <> System.Convert.ToChar(10) Then    'キャリッジリターンの後が改行ならその次の行から始める
                         Ptr = i
-                        LPos = Pos - Start + 1
+                        LPos = Pos - Start
                     End If
                 End If
 
@@ -1018,16 +1018,15 @@ Public Module StringLib
             Return [Str]
         End If
 
-        ' RStr is searched from one past LStr's start, so a one-character LStr cannot also serve
-        ' as the RStr.
-        CP2 = [Str].IndexOf(RStr, CP1 + 1)
+        ' RStr is searched from just past LStr, so LStr's own characters cannot also serve as the
+        ' RStr.
+        CP2 = [Str].IndexOf(RStr, CP1 + LStr.Length)
         If CP2 = -1 Then
             Return [Str]
         End If
 
-        ' Removal runs from LStr's start through RStr's first character: "a(bc)d" with "(" and ")"
-        ' gives "ad".
-        Return [Str].Remove(CP1, CP2 - CP1 + 1)
+        ' Removal runs from LStr's start through RStr's end: "a(bc)d" with "(" and ")" gives "ad".
+        Return [Str].Remove(CP1, CP2 - CP1 + RStr.Length)
 
     End Function
 
@@ -1049,14 +1048,14 @@ Public Module StringLib
             Return ""
         End If
 
-        CP2 = [Str].IndexOf(RStr, CP1 + 1)
+        CP2 = [Str].IndexOf(RStr, CP1 + LStr.Length)
         If CP2 = -1 Then
             Return ""
         End If
 
-        ' With one-character markers this is the text between them, both excluded: "a(bc)d" gives
-        ' "bc". A missing marker also gives "".
-        Return [Str].Substring(CP1 + 1, CP2 - CP1 - 1)
+        ' This is the text between the markers, both excluded: "a(bc)d" gives "bc". A missing
+        ' marker also gives "".
+        Return [Str].Substring(CP1 + LStr.Length, CP2 - CP1 - LStr.Length)
 
     End Function
 
