@@ -15,7 +15,7 @@ Public Module FileLib
     Public Const DRIVE_RAMDISK As Integer = 6
 
     ''' <summary>
-    ''' The argument must be a root path ending in a backslash.
+    ''' The argument must be a root path ending in a directory separator.
     ''' </summary>
     Public Declare Auto Function GetDriveType Lib "kernel32.dll" (
                    <MarshalAs(UnmanagedType.LPTStr)> ByVal nDrive As String) As Integer
@@ -43,8 +43,8 @@ Public Module FileLib
             GetDriveTypeStr = System.IO.Path.GetPathRoot(DriveName).ToUpper()
 
             ' GetPathRoot("C:") gives "C:", but GetDriveType needs "C:\".
-            If Not GetDriveTypeStr.EndsWith("\") Then
-                GetDriveTypeStr = GetDriveTypeStr & "\"
+            If Not GetDriveTypeStr.EndsWith(IO.Path.DirectorySeparatorChar) Then
+                GetDriveTypeStr = GetDriveTypeStr & IO.Path.DirectorySeparatorChar
             End If
 
             RetCode = GetDriveType(GetDriveTypeStr)
@@ -148,7 +148,7 @@ Public Module FileLib
             AFileStream.Close()
             CheckFile = 0
 
-        Catch ex1 As System.IO.FileLoadException
+        Catch ex1 As System.IO.IOException
             CheckFile = 2
 
         Catch ex2 As Exception

@@ -1,6 +1,24 @@
 Imports Xunit
 
 Public Class StringFileTests
+    Implements IDisposable
+
+    ' File jobs work in a fresh temporary folder, removed afterwards.
+    Private ReadOnly Tmp As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+
+    Public Sub New()
+        IO.Directory.CreateDirectory(Tmp)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        IO.Directory.Delete(Tmp, True)
+    End Sub
+
+    Private Function MakeFile(name As String, Optional text As String = "x") As String
+        Dim path = IO.Path.Combine(Tmp, name)
+        IO.File.WriteAllText(path, text)
+        Return path
+    End Function
 
     ' T1: Shift_JIS bytes of "日本語abc" by Python's shift_jis codec: 9 bytes, kanji 2 each.
     <Fact>
@@ -107,6 +125,161 @@ Public Class StringFileTests
         Assert.Equal("bc", StringLib.GetStrRange("a(bc)d", "(", ")"))
         Assert.Equal("abc", StringLib.GetStrRange("x<<abc>>y", "<<", ">>"))
         Assert.Equal("", StringLib.GetStrRange("abc", "(", ")"))
+    End Sub
+
+    ' F1: the program folder holds the running assemblies.
+    <Fact>
+    Public Sub F1_AppPath()
+        Assert.True(IO.File.Exists(IO.Path.Combine(FileLib.AppPath(), "maxacct.exe")))
+    End Sub
+
+    ' F2: codes from the doc comments; a file held open elsewhere gives 2, a ready fixed drive 0.
+    <Fact>
+    Public Sub F2_StatusChecks()
+        Dim f = MakeFile("a.txt"), missing = IO.Path.Combine(Tmp, "none")
+        Assert.Equal(0, FileLib.CheckDrive(Tmp))
+        Assert.Equal(0, FileLib.CheckFolder(Tmp))
+        Assert.Equal(1, FileLib.CheckFolder(missing))
+        Assert.True(FileLib.FileExist(f))
+        Assert.False(FileLib.FileExist(missing))
+        Assert.Equal(0, FileLib.CheckFile(f))
+        Assert.Equal(1, FileLib.CheckFile(missing))
+        Assert.Equal(0, FileLib.CheckPath(f))
+        Assert.Equal(1, FileLib.CheckPath(IO.Path.Combine(missing, "a.txt")))
+        Using IO.File.Open(f, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None)
+            Assert.Equal(2, FileLib.CheckFile(f))
+            Assert.Equal(2, FileLib.CheckPath(f))
+        End Using
+    End Sub
+
+    ' F3: no short names here, so the long name is the path itself; "*.txt" matches two files.
+    <Fact>
+    Public Sub F3_LongFileName()
+        Dim f = MakeFile("a.txt")
+        MakeFile("b.txt")
+        Assert.Equal(f, FileLib.GetLongFileName(f))
+        Assert.Equal("", FileLib.GetLongFileName(IO.Path.Combine(Tmp, "*.txt")))
+    End Sub
+
+    ' F4: _0000001.tmp is taken, so the next free name is _0000002.tmp.
+    <Fact>
+    Public Sub F4_TempFileName()
+        MakeFile("_0000001.tmp")
+        Assert.Equal(IO.Path.Combine(Tmp, "_0000002.tmp"), FileLib.GetTempFileName(Tmp))
+    End Sub
+
+    ' F5: folder with sub/, a.txt, b.csv, c.txt; lists are 1-based, *.txt before *.csv.
+    <Fact>
+    Public Sub F5_Listing()
+        Dim a = MakeFile("a.txt"), b = MakeFile("b.csv"), c = MakeFile("c.txt")
+        IO.Directory.CreateDirectory(IO.Path.Combine(Tmp, "sub"))
+        Dim list() As String = Nothing, n As Integer
+        Assert.Equal(0, FileLib.GetFolderList(Tmp, list, n))
+        Assert.Equal(New String() {Nothing, IO.Path.Combine(Tmp, "sub")}, list)
+        Assert.Equal(0, FileLib.GetFileList(Tmp, list, n))
+        Assert.Equal(3, n)
+        Array.Sort(list)
+        Assert.Equal(New String() {Nothing, a, b, c}, list)
+        Assert.Equal(0, FileLib.GetFileListWC(Tmp, "*.txt", list, n))
+        Assert.Equal(2, n)
+        Array.Sort(list)
+        Assert.Equal(New String() {Nothing, a, c}, list)
+        Assert.Equal(0, FileLib.GetFileListExt(Tmp, "txt|csv", list, n))
+        Assert.Equal(3, n)
+        Assert.Equal(b, list(3))
+    End Sub
+
+    <Fact>
+    Public Sub F6_CreateAndDelete()
+        Dim d = IO.Path.Combine(Tmp, "x", "y"), f = MakeFile("a.txt")
+        Assert.Equal(0, FileLib.MakeFolder(d))
+        Assert.True(IO.Directory.Exists(d))
+        Assert.Equal(0, FileLib.DeleteFolder(IO.Path.Combine(Tmp, "x")))
+        Assert.False(IO.Directory.Exists(IO.Path.Combine(Tmp, "x")))
+        Assert.Equal(0, FileLib.DeleteFile(f))
+        Assert.False(IO.File.Exists(f))
+    End Sub
+
+    <Fact>
+    Public Sub F7_CopyRenameSwap()
+        Dim a = MakeFile("a.txt", "A"), b = IO.Path.Combine(Tmp, "b.txt"), c = IO.Path.Combine(Tmp, "c.txt")
+        Assert.Equal(0, FileLib.CopyFile(a, b))
+        Assert.Equal("A", IO.File.ReadAllText(b))
+        Assert.Equal(0, FileLib.RenameFile(b, c))
+        Assert.False(IO.File.Exists(b))
+        IO.File.WriteAllText(c, "C")
+        Assert.Equal(0, FileLib.SwapPathName(a, c))
+        Assert.Equal("C", IO.File.ReadAllText(a))
+        Assert.Equal("A", IO.File.ReadAllText(c))
+    End Sub
+
+    ' F8: by hand on "/" paths.
+    <Fact>
+    Public Sub F8_BuildAndSplitPaths()
+        Dim folder As String = Nothing, name As String = Nothing, ext As String = Nothing
+        Assert.Equal("/d/a.txt", FileLib.MakePathName("/d", "a.txt"))
+        Assert.Equal("/d/a.txt", FileLib.MakePathNameExt("/d", "a", "txt"))
+        Assert.Equal("/d/a.txt", FileLib.MakePathNameExt("/d", "a", ".txt"))
+        Assert.Equal("/d", FileLib.GetFolderName("/d/a.txt"))
+        Assert.Equal("a.txt", FileLib.GetFileName("/d/a.txt"))
+        Assert.Equal(0, FileLib.SepPathName("/d/a.txt", folder, name))
+        Assert.Equal({"/d", "a.txt"}, {folder, name})
+        Assert.Equal(0, FileLib.SepPathNameExt("/d/a.b.txt", folder, name, ext))
+        Assert.Equal({"/d", "a.b", "txt"}, {folder, name, ext})
+        Assert.Equal(-1, FileLib.SepPathNameExt("/d/a", folder, name, ext))
+        Assert.Equal(0, FileLib.SepFileNameExt("a.txt", name, ext))
+        Assert.Equal({"a", "txt"}, {name, ext})
+        Assert.Equal(-1, FileLib.SepFileNameExt("a", name, ext))
+        Assert.Equal({"a", ""}, {name, ext})
+    End Sub
+
+    ' F9: the first ready drive's own label names it; a label no drive has gives "".
+    <Fact>
+    Public Sub F9_DriveByName()
+        Dim d = Array.Find(IO.DriveInfo.GetDrives(), Function(x) x.IsReady)
+        Assert.Equal(d.Name, FileLib.GetDriveByName(d.VolumeLabel))
+        Assert.Equal("", FileLib.GetDriveByName("no such label " & IO.Path.GetRandomFileName()))
+    End Sub
+
+    ' F10: five bytes written, the write time set by hand.
+    <Fact>
+    Public Sub F10_FileSizeAndTime()
+        Dim f = MakeFile("a.txt", "12345"), t = New Date(2020, 1, 2, 3, 4, 5)
+        IO.File.SetLastWriteTime(f, t)
+        Assert.Equal(5L, FileLib.GetFileSize(f))
+        Assert.Equal(t, FileLib.GetFileTime(f))
+        Assert.Equal(-1L, FileLib.GetFileSize(IO.Path.Combine(Tmp, "none")))
+        Assert.Equal(Date.MinValue, FileLib.GetFileTime(IO.Path.Combine(Tmp, "none")))
+    End Sub
+
+    ' Checks the file routines make: blank names, missing folders and the like, with their codes.
+    <Fact>
+    Public Sub F_BlankNamesAndMissingFolders()
+        Dim a = MakeFile("a.txt"), b = MakeFile("b.txt"), missing = IO.Path.Combine(Tmp, "none")
+        Dim list() As String = Nothing, n As Integer
+        Assert.False(FileLib.FileExist(" "))
+        Assert.Equal("", FileLib.GetLongFileName(" "))
+        Assert.Equal("", FileLib.GetTempFileName(" "))
+        Assert.Equal("", FileLib.GetTempFileName(missing))
+        Assert.Equal(1, FileLib.GetFolderList(missing, list, n))
+        Assert.Equal(1, FileLib.GetFileList(missing, list, n))
+        Assert.Equal(1, FileLib.GetFileListWC(missing, "*", list, n))
+        Assert.Equal(2, FileLib.GetFileListWC(Tmp, " ", list, n))
+        Assert.Equal(1, FileLib.GetFileListExt(missing, "txt", list, n))
+        Assert.Equal(2, FileLib.GetFileListExt(Tmp, " ", list, n))
+        Assert.Equal(1, FileLib.MakeFolder(" "))
+        Assert.Equal(1, FileLib.DeleteFolder(" "))
+        Assert.Equal(0, FileLib.DeleteFolder(missing))
+        Assert.Equal(1, FileLib.DeleteFile(" "))
+        Assert.Equal(0, FileLib.DeleteFile(missing))
+        Assert.Equal(1, FileLib.CopyFile(" ", b))
+        Assert.Equal(2, FileLib.CopyFile(a, a & " "))
+        Assert.Equal(3, FileLib.CopyFile(missing, b))
+        Assert.Equal(4, FileLib.CopyFile(a, b))
+        Assert.Equal(1, FileLib.RenameFile(a, " "))
+        Assert.Equal(2, FileLib.RenameFile(a, a))
+        Assert.Equal(3, FileLib.RenameFile(missing, b))
+        Assert.Equal(4, FileLib.RenameFile(a, b))
     End Sub
 
 End Class
