@@ -1,0 +1,126 @@
+Imports Xunit
+
+Public Class MatrixTests
+
+    ' "1 2; 3 4" -> 1-based matrix, row 0 and column 0 unused.
+    Private Shared Function Mat(s As String) As Double(,)
+        Dim rows = s.Split(";"c)
+        Dim n = rows(0).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries).Length
+        Dim a(rows.Length, n) As Double
+        For i = 1 To rows.Length
+            Dim r = rows(i - 1).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+            For j = 1 To n
+                a(i, j) = Double.Parse(r(j - 1), Globalization.CultureInfo.InvariantCulture)
+            Next
+        Next
+        Return a
+    End Function
+
+    ' M1: numpy.linalg.eig gives 4.8100302961 +- 2.8719477168i and 8.3799394077; A z = w z checked.
+    <Fact>
+    Public Sub M1_EigenGeneralMatrix()
+        Dim a = Mat("4 -2 1; 3 6 -4; 2 1 8")
+        Dim wr(3), wi(3), zr(3, 3), zi(3, 3) As Double, ier As Integer = -1
+        MatrixLib.eigen(3, CType(a.Clone(), Double(,)), wr, wi, zr, zi, ier)
+        Assert.Equal(0, ier)
+        For j = 1 To 3
+            If wi(j) = 0 Then
+                Assert.Equal(8.3799394077, wr(j), 0.000000001)
+            Else
+                Assert.Equal(4.8100302961, wr(j), 0.000000001)
+                Assert.Equal(2.8719477168, Math.Abs(wi(j)), 0.000000001)
+            End If
+            Dim nrm = 0.0
+            For i = 1 To 3
+                Dim sr = -(wr(j) * zr(i, j) - wi(j) * zi(i, j)), si = -(wr(j) * zi(i, j) + wi(j) * zr(i, j))
+                For k = 1 To 3
+                    sr += a(i, k) * zr(k, j)
+                    si += a(i, k) * zi(k, j)
+                Next
+                Assert.Equal(0, sr, 0.000000001)
+                Assert.Equal(0, si, 0.000000001)
+                nrm += zr(i, j) ^ 2 + zi(i, j) ^ 2
+            Next
+            Assert.True(nrm > 0.01)
+        Next
+    End Sub
+
+    ' M3: det by cofactors 2 (12 - 2) + 1 (4 - 0) = 24; rows 1, 2 of the second are dependent.
+    <Fact>
+    Public Sub M3_DeterminantFullPivoting()
+        Dim det As Double
+        MatrixLib.dmgt(Mat("2 -1 0; 1 3 2; 0 1 4"), 3, det)
+        Assert.Equal(24.0, det, 0.000000001)
+        MatrixLib.dmgt(Mat("1 2 3; 2 4 6; 1 0 1"), 3, det)
+        Assert.Equal(0.0, det)
+    End Sub
+
+    ' M4: y = 2 A x + 3 y and A'(1, 1, 1) by hand; band matrix diag 2, super 1, sub 4 times (1, 2, 3).
+    <Fact>
+    Public Sub M4_MatrixVectorGeneralAndBand()
+        Dim a = Mat("1 2; 3 4; 5 6")
+        Dim y() As Double = {0, 1, 1, 1}
+        MatrixLib.dgemv("N"c, 3, 2, 2.0, a, {0, 2.0, 1.0}, 1, 3.0, y, 1)
+        Assert.Equal({0, 11.0, 23.0, 35.0}, y)
+        Dim yt(2) As Double
+        MatrixLib.dgemv("t"c, 3, 2, 1.0, a, {0, 1.0, 1.0, 1.0}, 1, 0.0, yt, 1)
+        Assert.Equal({0, 9.0, 12.0}, yt)
+        ' band storage ab(ku + 1 + i - j, j) = a(i, j), kl = ku = 1
+        Dim yb(3) As Double
+        MatrixLib.dgbmv("n"c, 3, 3, 1, 1, 1.0, Mat("0 1 1; 2 2 2; 4 4 0"), {0, 1.0, 2.0, 3.0}, 1, 0.0, yb, 1)
+        Assert.Equal({0, 4.0, 11.0, 14.0}, yb)
+    End Sub
+
+    ' M5: C = A B + C with A 2x3, B 3x2 (m, k, n = 2, 3, 2) and A' B', by hand.
+    <Fact>
+    Public Sub M5_MatrixMatrix()
+        Dim c = Mat("1 1; 1 1")
+        MatrixLib.dgemm("n"c, "n"c, 2, 3, 2, 1.0, Mat("1 2 3; 4 5 6"), Mat("1 0; 0 1; 1 1"), 1.0, c)
+        Assert.Equal(Mat("5 6; 11 12"), c)
+        MatrixLib.dgemm("t"c, "t"c, 2, 3, 2, 2.0, Mat("1 4; 2 5; 3 6"), Mat("1 0 1; 0 1 1"), 0.0, c)
+        Assert.Equal(Mat("8 10; 20 22"), c)
+    End Sub
+
+    ' M6: inverses from the adjugate: det -7 for the general matrix, det 67 for the symmetric one.
+    <Fact>
+    Public Sub M6_Inverses()
+        Dim ier As Integer = -1
+        Dim g = Mat("0 2 1; 1 1 0; 3 0 2"), gi = Mat("-2 4 1; 2 3 -1; 3 -6 2")
+        MatrixLib.luinv(g, 3, 0.000000001, ier)
+        Assert.Equal(0, ier)
+        Dim s = Mat("4 2 1; 2 5 3; 1 3 6"), si = Mat("21 -9 1; -9 23 -10; 1 -10 16")
+        MatrixLib.ldinv(s, 3, 0.000000001, ier)
+        Assert.Equal(0, ier)
+        For i = 1 To 3
+            For j = 1 To 3
+                Assert.Equal(gi(i, j) / 7, g(i, j), 0.000000001)
+                Assert.Equal(si(i, j) / 67, s(i, j), 0.000000001)
+            Next
+        Next
+    End Sub
+
+    ' Error returns: wrong sizes and singular input, one case per check.
+    <Theory>
+    <InlineData("eigrs ne > n", 2)>
+    <InlineData("luinv singular", 1)>
+    <InlineData("luinv n = 1", 2)>
+    <InlineData("ldinv singular", 1)>
+    <InlineData("ldinv n = 0", 2)>
+    <InlineData("svdec m", 9000)>
+    <InlineData("svdec n", 9001)>
+    Public Sub M_ErrorReturns(which As String, expected As Integer)
+        Dim a = Mat("1 2; 2 4"), ier As Integer = 0, nrank As Integer
+        Dim d(2), v(2, 2), g(2, 2), e(2) As Double
+        Select Case which
+            Case "eigrs ne > n" : MatrixLib.eigrs(a, 2, 3, 0, -1.0, e, v, ier)
+            Case "luinv singular" : MatrixLib.luinv(a, 2, 0.000000001, ier)
+            Case "luinv n = 1" : MatrixLib.luinv(a, 1, 0.000000001, ier)
+            Case "ldinv singular" : MatrixLib.ldinv(a, 2, 0.000000001, ier)
+            Case "ldinv n = 0" : MatrixLib.ldinv(a, 0, 0.000000001, ier)
+            Case "svdec m" : MatrixLib.svdec(a, 3, 2, -1.0, 1, d, v, nrank, ier)
+            Case "svdec n" : MatrixLib.svdec(a, 2, 2, -1.0, 1, d, New Double(1, 1) {}, nrank, ier)
+        End Select
+        Assert.Equal(expected, ier)
+    End Sub
+
+End Class
