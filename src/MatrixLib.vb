@@ -1157,7 +1157,7 @@ LABEL185:
             '.....new starting vector for close eigenvalues.....
             If (j <> 1 AndAlso Math.Abs(e(j) - e(j - 1)) < f) Then
                 For l = 1 To n
-                    seed = seed * 48828125.0
+                    seed = (CLng(seed) * 48828125L) Mod 2147483648L
                     v(l, j) = seed * 4.656613E-10
                 Next l
             End If
@@ -1255,6 +1255,7 @@ LABEL185:
         ' With nv<0 the vectors keep this scaling and are not orthonormalised.
         If (nv < 0) Then Exit Sub
         '.....orthogonalization for close eigenvalues and normalization.....
+        q = 1
         For j = 1 To nvec
             If (j <> 1) Then
                 ' Vectors of a group of close eigenvalues are orthogonalised by Gram-Schmidt

@@ -45,6 +45,30 @@ Public Class MatrixTests
         Next
     End Sub
 
+    ' M2: eigenvalues of I + J (n + 1, then 1s) and of diag(1, 1, 5) by hand; A v = e v and
+    ' V'V = I from the definition. Close eigenvalues need a fresh start vector and Gram-Schmidt.
+    <Theory>
+    <InlineData("2 1 1 1 1 1; 1 2 1 1 1 1; 1 1 2 1 1 1; 1 1 1 2 1 1; 1 1 1 1 2 1; 1 1 1 1 1 2", 6, "7 1 1 1 1 1")>
+    <InlineData("1 0 0; 0 1 0; 0 0 5", -3, "1 1 5")>
+    Public Sub M2_EigrsSymmetric(s As String, ne As Integer, ev As String)
+        Dim a = Mat(s), n = UBound(a, 1), ier As Integer
+        Dim e(n), v(n, n) As Double
+        MatrixLib.eigrs(CType(a.Clone(), Double(,)), n, ne, n, 0.000000000001, e, v, ier)
+        Dim want = Mat(ev)
+        For j = 1 To n
+            Assert.Equal(want(1, j), e(j), 0.00000001)
+            For i = 1 To n
+                Dim r = -e(j) * v(i, j), dot = 0.0
+                For k = 1 To n
+                    r += a(i, k) * v(k, j)
+                    dot += v(k, i) * v(k, j)
+                Next
+                Assert.Equal(0, r, 0.00000001)
+                Assert.Equal(If(i = j, 1.0, 0.0), dot, 0.00000001)
+            Next
+        Next
+    End Sub
+
     ' M3: det by cofactors 2 (12 - 2) + 1 (4 - 0) = 24; rows 1, 2 of the second are dependent.
     <Fact>
     Public Sub M3_DeterminantFullPivoting()
