@@ -2363,7 +2363,7 @@ LABEL185:
     End Sub
     Sub ginv(ByVal a(,) As Double, ByVal m As Integer, ByVal n As Integer, _
         ByVal d() As Double, ByVal v(,) As Double, ByVal nrank As Integer, _
-        ByRef g(,) As Double, ByVal ier As Integer)
+        ByRef g(,) As Double, ByRef ier As Integer)
 
         'ginv calculates the generalized inverse of any real matrix A.
         '  the singular value decomposition of A is used.

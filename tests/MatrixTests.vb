@@ -132,6 +132,8 @@ Public Class MatrixTests
     <InlineData("ldinv n = 0", 2)>
     <InlineData("svdec m", 9000)>
     <InlineData("svdec n", 9001)>
+    <InlineData("ginv m", 9000)>
+    <InlineData("ginv n", 9000)>
     Public Sub M_ErrorReturns(which As String, expected As Integer)
         Dim a = Mat("1 2; 2 4"), ier As Integer = 0, nrank As Integer
         Dim d(2), v(2, 2), g(2, 2), e(2) As Double
@@ -143,6 +145,8 @@ Public Class MatrixTests
             Case "ldinv n = 0" : MatrixLib.ldinv(a, 0, 0.000000001, ier)
             Case "svdec m" : MatrixLib.svdec(a, 3, 2, -1.0, 1, d, v, nrank, ier)
             Case "svdec n" : MatrixLib.svdec(a, 2, 2, -1.0, 1, d, New Double(1, 1) {}, nrank, ier)
+            Case "ginv m" : MatrixLib.ginv(a, 0, 2, d, v, 2, g, ier)
+            Case "ginv n" : MatrixLib.ginv(a, 2, 2, d, v, 2, New Double(1, 2) {}, ier)
         End Select
         Assert.Equal(expected, ier)
     End Sub
