@@ -2473,7 +2473,7 @@ LABEL185:
             y = a(l, l)
             zzz = System.Math.Sqrt(z)
             ' zzz takes the sign opposite to y, so y-zzz adds magnitudes and does not cancel.
-            zzz = -zzz * System.Math.Sign(y)
+            zzz = -zzz * If(y < 0, -1, 1)
             fg = y * zzz - z
             a(l, l) = y - zzz
 
@@ -2482,7 +2482,7 @@ LABEL185:
                 For j = l To m
                     z = z + (a(j, l) * a(j, i))
                 Next j
-                z = z / fg
+                If (fg <> 0) Then z = z / fg
                 For j = l To m
                     a(j, i) = a(j, i) + (z * a(j, l))
                 Next j
@@ -2504,7 +2504,7 @@ LABEL185:
                     Next i
                     y = a(l, (l + 1))
                     zzz = System.Math.Sqrt(z)
-                    zzz = -zzz * System.Math.Sign(y)
+                    zzz = -zzz * If(y < 0, -1, 1)
                     fg = y * zzz - z
                     a(l, l + 1) = y - zzz
                     For i = (l + 1) To n
@@ -2638,8 +2638,8 @@ LABEL185:
                         givens(d(m1), y, z, z1, d(m1))
                         If (lmat <> 0) Then
                             For j = 1 To m
-                                zzz = (z * a(j, i - 1) + z1 * a(j, m1))
-                                a(j, m1) = (-z1 * a(j, i - 1) + z * a(j, m1))
+                                zzz = (z * a(j, i - 1) - z1 * a(j, m1))
+                                a(j, m1) = (z1 * a(j, i - 1) + z * a(j, m1))
                                 a(j, i - 1) = zzz
                             Next j
                         End If
@@ -2732,7 +2732,7 @@ LABEL185:
                 z = d(j - 1)
                 k = j - 1
                 For h = j To n '
-                    If (z > d(h)) Then '
+                    If (z < d(h)) Then '
                         z = d(h) 'change singular values
                         k = h
                     End If

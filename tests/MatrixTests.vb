@@ -123,6 +123,42 @@ Public Class MatrixTests
         Next
     End Sub
 
+    ' M7: singular values, rank and pinv from numpy.linalg (svd, matrix_rank, pinv); U S V' = A.
+    <Theory>
+    <InlineData("1 2; 3 4; 5 6", "9.5255180916 0.5143005807", 2, "-1.333333333333 -0.333333333333 0.666666666667; 1.083333333333 0.333333333333 -0.416666666667")>
+    <InlineData("0 1; 1 0", "1 1", 2, "0 1; 1 0")>
+    <InlineData("0 1; 0 1", "1.4142135624 0", 1, "0 0; 0.5 0.5")>
+    <InlineData("1 1 0; 0 1e-20 1; 0 0 1", "1.4142135624 1.4142135624 5e-21", 2, "0.5 0 0; 0.5 0 0; 0 0.5 0.5")>
+    <InlineData("1e-17 0; 0 3", "3 1e-17", 1, "0 0; 0 0.333333333333")>
+    Public Sub M7_SvdAndGeneralizedInverse(s As String, sv As String, rank As Integer, pinv As String)
+        Dim a = Mat(s), u = Mat(s), m = UBound(a, 1), n = UBound(a, 2)
+        Dim d(n), v(n, n), g(n, m) As Double, nrank, ier As Integer
+        MatrixLib.svdec(u, m, n, -1.0, 1, d, v, nrank, ier)
+        Assert.Equal(0, ier)
+        Assert.Equal(rank, nrank)
+        Dim want = Mat(sv)
+        For k = 1 To n
+            Assert.Equal(want(1, k), d(k), 0.000000001)
+        Next
+        For i = 1 To m
+            For j = 1 To n
+                Dim usv = 0.0
+                For k = 1 To n
+                    usv += u(i, k) * d(k) * v(j, k)
+                Next
+                Assert.Equal(a(i, j), usv, 0.000000000001)
+            Next
+        Next
+        MatrixLib.ginv(u, m, n, d, v, nrank, g, ier)
+        Assert.Equal(0, ier)
+        Dim p = Mat(pinv)
+        For i = 1 To n
+            For j = 1 To m
+                Assert.Equal(p(i, j), g(i, j), 0.000000001)
+            Next
+        Next
+    End Sub
+
     ' Error returns: wrong sizes and singular input, one case per check.
     <Theory>
     <InlineData("eigrs ne > n", 2)>
