@@ -38,8 +38,8 @@ Module StatLib
     Public Sub maxtctp2s(ByRef dt(,) As Double, ByRef mx() As Integer, _
                          ByRef m As Integer, ByRef n As Integer, _
                          ByRef ss As Double, ByRef ta() As Double, _
-                         ByVal tmax As Double, ByVal imax As Integer, _
-                         ByVal mstep As Integer)
+                         ByRef tmax As Double, ByRef imax As Integer, _
+                         ByRef mstep As Integer)
         'Critical Value for Multiple Group Variance Ratio t-test
         'Order Test
         ' Input
@@ -426,16 +426,16 @@ Module StatLib
             xn2 = 0.0
             For j = 1 To i
                 sn1 = sn1 + mx(j)
-                xn1 = xn1 + b(j)
+                xn1 = xn1 + mx(j) * b(j)
             Next j
             For j = i + 1 To n
                 sn2 = sn2 + mx(j)
-                xn2 = xn2 + b(j)
+                xn2 = xn2 + mx(j) * b(j)
             Next j
-            ' mtl(i) is the plain (not count-weighted) mean of b over the right groups minus that
-            ' over the left, divided by the standard error factor. With b = 0, 1, 2.5 and mx = 4,
-            ' 4, 4: mtl(1) = 1.75 / sqrt(1/4 + 1/8) = 2.858.
-            mtl(i) = (1.0 / Sqrt(1.0 / sn1 + 1.0 / sn2)) * (xn2 / (n - i) - xn1 / i)
+            ' mtl(i) is the count-weighted mean of b over the right groups minus that over the
+            ' left, divided by the standard error factor, as maxttest compares them. With b = 0,
+            ' 1, 2.5 and mx = 4, 4, 4: mtl(1) = 1.75 / sqrt(1/4 + 1/8) = 2.858.
+            mtl(i) = (1.0 / Sqrt(1.0 / sn1 + 1.0 / sn2)) * (xn2 / sn2 - xn1 / sn1)
         Next i
 
         'Fk(Gk)
@@ -590,7 +590,7 @@ Module StatLib
         Dim lim1, lim2 As Double
         Dim t As maxtFunc
         Dim sn1, sn2, xn1, xn2, cval, nv, avv, bbv As Double
-        Dim a() As Double
+        Dim a(), b() As Double
         Dim f1 As Double
 
         'Initialization
@@ -640,6 +640,7 @@ Module StatLib
 
         'Number Caluculation Alpha
         ReDim a(n - 1)
+        ReDim b(n)
         ReDim mtl(n)
         If sigma > 0.0 Then
             '   Normalization Difference
@@ -648,11 +649,12 @@ Module StatLib
             Next j
         End If
         '   Since Alpha Value
-        mtl(1) = 0.0
+        ' b(j) is a(1) + ... + a(j-1), as in maxtpwr2; mtl is filled from it below.
+        b(1) = 0.0
         For j = 2 To n
-            mtl(j) = 0.0
-            For i = 1 To n - 1
-                mtl(j) = mtl(j) + a(i)
+            b(j) = 0.0
+            For i = 1 To j - 1
+                b(j) = b(j) + a(i)
             Next i
         Next j
 
@@ -662,15 +664,15 @@ Module StatLib
             xn1 = 0.0
             For j = 1 To i
                 sn1 = sn1 + mx(j)
-                xn1 = xn1 + mtl(j)
+                xn1 = xn1 + mx(j) * b(j)
             Next j
             sn2 = 0.0
             xn2 = 0.0
             For j = i + 1 To n
                 sn2 = sn2 + mx(j)
-                xn2 = xn2 + mtl(j)
+                xn2 = xn2 + mx(j) * b(j)
             Next j
-            mtl(i) = (1.0 / Sqrt(1.0 / sn1 + 1.0 / sn2)) * (xn2 / (n - i) - xn1 / i)
+            mtl(i) = (1.0 / Sqrt(1.0 / sn1 + 1.0 / sn2)) * (xn2 / sn2 - xn1 / sn1)
         Next i
 
         'Numerical Integration
