@@ -109,8 +109,9 @@ Module IntegLib
                 abpa2 = (b + a) / 2.0
                 abma2 = abpa2
             Case Else
-                abpa2 = 0.0
-                abma2 = 0.0
+                ' Column 2 holds d = 1 - t, so the points are a + ba2 * d and b - ba2 * d.
+                abpa2 = a
+                abma2 = b
         End Select
         aerrl = 0.0
         aerru = 0.0
@@ -135,7 +136,7 @@ Module IntegLib
         iup = 0
         iilow = 0
         iiup = 0
-        sum = func(defpt(0, l) * ba2 + abma2) * defwt(0)
+        sum = func(defpt(0, l) * ba2 + abpa2) * defwt(0)
         ' neval is not reset here, so it keeps counting across calls.
         neval = neval + 1
         '
@@ -163,7 +164,7 @@ Module IntegLib
                 End If
             End If
             If iup <= 1 Then
-                fcl = func(defpt(m, l) * ba2 + abma2) * defwt(m)
+                fcl = func(abma2 - defpt(m, l) * ba2) * defwt(m)
                 neval = neval + 1
                 sum += fcl
                 If Abs(fcl) <= reltol Then
@@ -209,7 +210,7 @@ Module IntegLib
             Next
 
             For m = ichoice To iiup Step ilow
-                sum += func(defpt(m, l) * ba2 + abma2) * defwt(m)
+                sum += func(abma2 - defpt(m, l) * ba2) * defwt(m)
                 neval = neval + 1
             Next
             ' sum is Riemann Integral

@@ -4,6 +4,8 @@ Public Class PowerIntegTests
 
     Public Sub New()
         IntegLib.laupw()
+        IntegLib.fiab()
+        IntegLib.hiab()
     End Sub
 
     ' S3: groups {1,3}, {4,6}, {9,11}, ss = 1. k = 3: split 2 has t = 6.5 / sqrt(3/4) = 7.506 >=
@@ -54,6 +56,46 @@ Public Class PowerIntegTests
         pwr = -1
         StatLib.maxtpwr(0.05, 1, {0, 4}, {0, 10.0}, 2.0, 0.00001, pwr)
         Assert.Equal(0.0, pwr)
+    End Sub
+
+    ' I1: integral of x^2 over [1,3] = 26/3 and over [0,1] = 1/3, of x^(-1/2) over [0,1] = 2
+    ' (column 2, singular end); l outside 1..2 is taken as 1 (iform = 1).
+    <Theory>
+    <InlineData(1, 1.0, 3.0, 2, 26.0 / 3.0, 1)>
+    <InlineData(2, 0.0, 1.0, -0.5, 2.0, 2)>
+    <InlineData(3, 0.0, 1.0, 2, 1.0 / 3.0, 1)>
+    Public Sub I1_FiniteInterval(l As Integer, a As Double, b As Double, p As Double, expected As Double, form As Integer)
+        Dim v As Double
+        IntegLib.defint(Function(x) x ^ p, a, b, 0.0000000001, l, v)
+        Assert.Equal(expected, v, 0.000001)
+        Assert.Equal(form, IntegLib.iform)
+    End Sub
+
+    ' I2: integral of e^-x over [0, inf) = 1.
+    <Fact>
+    Public Sub I2_HalfInfiniteInterval()
+        Dim v As Double
+        IntegLib.dehint(Function(x) Math.Exp(-x), 0.0, 0.0000000001, v)
+        Assert.Equal(1.0, v, 0.000001)
+    End Sub
+
+    ' I3: double integral of e^(-x1-x2) = 1; triple integral of x1 x2 e^(-x1-2x2-3x3) = 1 x 1/4 x
+    ' 1/3 = 1/12 (hand sums).
+    <Fact>
+    Public Sub I3_DoubleAndTripleIntegrals()
+        Dim v As Double
+        IntegLib.deh2int(Function(x) Math.Exp(-IntegLib.h2x1 - x), 0.0, 0.0, 0.00000001, v)
+        Assert.Equal(1.0, v, 0.000001)
+        IntegLib.deh3int(Function(x) IntegLib.h3x1 * IntegLib.h3x2 * Math.Exp(-IntegLib.h3x1 - 2 * IntegLib.h3x2 - 3 * x), 0.0, 0.0, 0.0, 0.00000001, v)
+        Assert.Equal(1.0 / 12.0, v, 0.000001)
+    End Sub
+
+    ' I4: integral of sin over [0, pi] = 2.
+    <Fact>
+    Public Sub I4_GaussLegendre257()
+        Dim v As Double
+        IntegLib.lauint(Function(x) Math.Sin(x), 0.0, Math.PI, 0.0000000001, v)
+        Assert.Equal(2.0, v, 0.000001)
     End Sub
 
 End Class
