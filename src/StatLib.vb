@@ -3908,8 +3908,8 @@ Module StatLib
     End Function
 
     ''' <summary>
-    ''' Converts the beta point through x = n / (n + t^2); q is one-sided, hence 2q. q &gt; 0.5
-    ''' gives a negative point.
+    ''' Converts the beta point through x = n / (n + t^2); q is one-sided, hence twice the smaller
+    ''' tail. q &gt; 0.5 gives a negative point.
     ''' </summary>
     Public Sub tpnt(ByVal n As Integer, ByVal q As Double, ByVal eps As Double, ByRef t As Double)
         'Percentage Point of t-distribution
