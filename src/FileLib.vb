@@ -300,14 +300,14 @@ Public Module FileLib
             Exit Function
         End If
 
-        Count = System.IO.Directory.GetDirectories(FolderName).Length
-
-        If Count < 1 Then
-            GetFolderList = 0
-            Exit Function
-        End If
-
         Try
+            Count = System.IO.Directory.GetDirectories(FolderName).Length
+
+            If Count < 1 Then
+                GetFolderList = 0
+                Exit Function
+            End If
+
             ReDim List(Count)
             NumCur = 1
 
@@ -342,14 +342,14 @@ Public Module FileLib
             Exit Function
         End If
 
-        Count = System.IO.Directory.GetFiles(FolderName).Length
-
-        If Count < 1 Then
-            GetFileList = 0
-            Exit Function
-        End If
-
         Try
+            Count = System.IO.Directory.GetFiles(FolderName).Length
+
+            If Count < 1 Then
+                GetFileList = 0
+                Exit Function
+            End If
+
             ReDim List(Count)
             NumCur = 1
 
@@ -600,8 +600,11 @@ Public Module FileLib
             System.IO.File.SetAttributes(SourceName,
                                          IO.FileAttributes.Normal)
 
-            System.IO.File.Copy(SourceName, DestName)
-            System.IO.File.SetAttributes(SourceName, CurAttrib)
+            Try
+                System.IO.File.Copy(SourceName, DestName)
+            Finally
+                System.IO.File.SetAttributes(SourceName, CurAttrib)
+            End Try
 
             CopyFile = 0
 

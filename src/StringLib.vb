@@ -254,7 +254,7 @@ Public Module StringLib
 
         '開始バイト位置が文字列を超えている
         If Ptr = -1 Then
-            Return [str]
+            Return ""
         End If
 
         Return [str].Substring(Ptr, Len)
@@ -311,7 +311,7 @@ Public Module StringLib
 
         '開始バイト位置が文字列を超えている
         If Ptr = -1 Then
-            Return [str]
+            Return ""
         End If
 
         Return [str].Substring(Ptr, Len)

@@ -43,6 +43,8 @@ Public Class StringFileTests
         Assert.Equal("語a", StringLib.MidA("日本語abc", 4, 3))
         ' bytes 3-5 are LF, c, d; the LF after a CR is skipped
         Assert.Equal("cd", StringLib.MidA2("ab" & vbCrLf & "cd", 3, 3))
+        Assert.Equal("", StringLib.MidA("abc", 3, 1))
+        Assert.Equal("", StringLib.MidA2("abc", 5, 2))
         Assert.Equal("ｱｲｳ  ", StringLib.PaddStr("ｱｲｳ", 5, 0))
         Assert.Equal("  日本", StringLib.PaddStr("日本", 6, 1))
     End Sub
@@ -205,6 +207,11 @@ Public Class StringFileTests
         Dim a = MakeFile("a.txt", "A"), b = IO.Path.Combine(Tmp, "b.txt"), c = IO.Path.Combine(Tmp, "c.txt")
         Assert.Equal(0, FileLib.CopyFile(a, b))
         Assert.Equal("A", IO.File.ReadAllText(b))
+        ' A copy into a missing folder fails and leaves a read-only source read-only.
+        IO.File.SetAttributes(b, IO.FileAttributes.ReadOnly)
+        Assert.Equal(-1, FileLib.CopyFile(b, IO.Path.Combine(Tmp, "none", "d.txt")))
+        Assert.Equal(IO.FileAttributes.ReadOnly, IO.File.GetAttributes(b))
+        IO.File.SetAttributes(b, IO.FileAttributes.Normal)
         Assert.Equal(0, FileLib.RenameFile(b, c))
         Assert.False(IO.File.Exists(b))
         IO.File.WriteAllText(c, "C")
