@@ -694,7 +694,7 @@ Module MathLib
          For j = 1 To n : p(np, j) = a(j) : Next j
 
          'Generation permutation process
-         j = n - 1 : While (a(j) >= a(j + 1)) : j -= 1 : End While
+         j = n - 1 : While (j > 0 AndAlso a(j) >= a(j + 1)) : j -= 1 : End While
          If (j = 0) Then Exit Sub
          ' The suffix after j is non-increasing, so this stops at or after j + 1.
          k = n : While (a(j) >= a(k)) : k -= 1 : End While
