@@ -1190,11 +1190,11 @@ LABEL185:
                         m = m - 1
                     Loop While (m > 0)
                 End If
-                If (k = 0) Then Exit Do
+                If (k <> 0) Then Exit Do
                 k = 1
                 '.....forward substitution.....
                 For l = 1 To n - 1
-                    If (ip(l) <> 0) Then
+                    If (ip(l) = 0) Then
                         v(l + 1, j) = v(l + 1, j) - wk(l, 5) * v(l, j)
                     Else
                         xm = v(l, j)

@@ -69,6 +69,23 @@ Public Class MatrixTests
         Next
     End Sub
 
+    ' M2: with eps = 1e-4 the eigenvalues are rough, and the second inverse-iteration step still
+    ' brings the vectors of tridiagonal [4 1; 1 3 1; 1 2 1; 1 1] to numpy.linalg.eigh's.
+    <Fact>
+    Public Sub M2_EigrsVectorsFromRoughEigenvalues()
+        Dim a = Mat("4 1 0 0; 1 3 1 0; 0 1 2 1; 0 0 1 1"), ier As Integer
+        Dim e(4), v(4, 4) As Double
+        MatrixLib.eigrs(a, 4, 4, 4, 0.0001, e, v, ier)
+        Dim want = Mat("0.77795055 0.57979195 0.23394946 0.06246513; 0.55327108 -0.45518556 -0.63396770 -0.29117378; " &
+                       "0.29117378 -0.63396770 0.45518556 0.55327108; 0.06246513 -0.23394946 0.57979195 -0.77795055")
+        For j = 1 To 4
+            Dim sign = Math.Sign(want(j, 1) * v(1, j))
+            For i = 1 To 4
+                Assert.Equal(want(j, i), sign * v(i, j), 0.000001)
+            Next
+        Next
+    End Sub
+
     ' M3: det by cofactors 2 (12 - 2) + 1 (4 - 0) = 24; rows 1, 2 of the second are dependent.
     <Fact>
     Public Sub M3_DeterminantFullPivoting()
