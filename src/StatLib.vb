@@ -1276,10 +1276,10 @@ Module StatLib
             Next j
         Next i
         Call ldinv(vrs, nn, eps, isw)
-        ' End stops the whole application, not just this routine, whenever ldinv reports a nonzero
-        ' isw.
+        ' A covariance that ldinv cannot invert returns x2 = 0, p = 0 and a blank judge.
         If isw <> 0 Then
-            End
+            x2 = 0.0 : p = 0.0 : g = ""
+            Exit Sub
         End If
 
         'Qi() Established
@@ -2948,7 +2948,7 @@ Module StatLib
         Next j
 
         'Error Variance
-        ve = (ss - m * (m + 1) * (m + 1) / 4.0) / (m - 1)
+        ve = (ss - m * (m + 1.0) * (m + 1.0) / 4.0) / (m - 1)
         ' ve is the sample variance of all m ranks.
         If ve <= 0.0 Then
             Exit Sub
@@ -3213,9 +3213,9 @@ Module StatLib
         t6 = t5 * tp
         u2m = up * up - 1.0
         lambda = tp - up + (-up * t2 - tp) / (4 * n) _
-               + (up * t4 + 4.0 * u2m * t3 / 3.0 + 2.0 * up * t2 + tp) / (32 * n * n) _
+               + (up * t4 + 4.0 * u2m * t3 / 3.0 + 2.0 * up * t2 + tp) / (32.0 * n * n) _
                + (-3.0 * up * t6 - 8.0 * u2m * t5 _
-               + (-6.0 * up * t4 + 4.0 * u2m * t3 + 12.0 * up * t2 + 15.0 * tp)) / (384 * n * n * n)
+               + (-6.0 * up * t4 + 4.0 * u2m * t3 + 12.0 * up * t2 + 15.0 * tp)) / (384.0 * n * n * n)
 
         hstep = 0.00000001
         For it = 1 To 100
@@ -3610,7 +3610,7 @@ Module StatLib
 
     ''' <summary>
     ''' Exact interval through F points: pu = n1 F / (n2 + n1 F) with n1 = 2(x + 1) and n2 = 2(n -
-    ''' x); pl uses the mirrored degrees of freedom.
+    ''' x); pl uses the mirrored degrees of freedom. x = 0 gives pl = 0 and x = n gives pu = 1.
     ''' </summary>
     Public Sub bici(ByVal alpha As Double, ByVal n As Integer, ByVal x As Integer, _
                     ByRef p As Double, ByRef pl As Double, ByRef pu As Double)
@@ -3630,11 +3630,11 @@ Module StatLib
         n1 = 2 * (x + 1)
         n2 = 2 * (n - x)
         Call fpnt(n1, n2, alpha, 1.0E-15, fv)
-        pu = n1 * fv / (n2 + n1 * fv)
+        pu = If(x < n, n1 * fv / (n2 + n1 * fv), 1.0)
         n1 = 2 * (n - x + 1)
         n2 = 2 * x
         Call fpnt(n1, n2, alpha, 1.0E-15, fv)
-        pl = n2 / (n2 + n1 * fv)
+        pl = If(x > 0, n2 / (n2 + n1 * fv), 0.0)
     End Sub
 
     ''' <summary>
@@ -3668,7 +3668,7 @@ Module StatLib
         c2 = 1.0 - a2
         b2 = c2 * c2
         fv = ((c1 * c2 + up * Sqrt(b1 * a2 + b2 * a1 - a1 * a2 * u2)) / (b2 - a2 * u2)) ^ 3.0
-        pu = n1 * fv / (n2 + n1 * fv)
+        pu = If(x < n, n1 * fv / (n2 + n1 * fv), 1.0)
 
         n1 = 2 * (n - x + 1)
         n2 = 2 * x
@@ -3679,7 +3679,7 @@ Module StatLib
         c2 = 1.0 - a2
         b2 = c2 * c2
         fv = ((c1 * c2 + up * Sqrt(b1 * a2 + b2 * a1 - a1 * a2 * u2)) / (b2 - a2 * u2)) ^ 3.0
-        pl = n2 / (n2 + n1 * fv)
+        pl = If(x > 0, n2 / (n2 + n1 * fv), 0.0)
     End Sub
 
     ''' <summary>
@@ -4099,7 +4099,7 @@ Module StatLib
         cf(7) = ((((-5139.0 * z2 - 547848.0) * z2 - 2742210.0) * z2 + 7016224.0) * z2 + 375013259.0) * z / 358400.0 / 59049.0
         cf(8) = (((((-364176.0 * z2 + 6208146.0) * z2 + 125735778.0) * z2 + 303753831.0) * z2 - 672186949.0) * z2 - 2432820224.0) / 17537553.0 / 112000.0
         cf(9) = (((((199112985.0 * z2 + 1885396761.0) * z2 - 31857434154.0) * z2 - 287542736226.0) * z2 - 556030221167.0) * z2 + 487855454729.0) * z / 2087956777984000.0
-        x2 = n + 1.14213562373095 * Sqrt(n) * z + (z2 - 1.0) / 3.0 * 2.0
+        x2 = n + 1.4142135623731 * Sqrt(n) * z + (z2 - 1.0) / 3.0 * 2.0
         For i = 1 To 9
             x2 = x2 + Sqrt(2.0 ^ (i + 2) * n ^ (-i)) * cf(i)
         Next i

@@ -4,7 +4,8 @@ Imports Xunit
 Public Class DistributionTests
 
     ' S17: power of the one-sided 5% t test, scipy nct.sf(t.isf(0.05, n), n, 2) for n = 1, 2, 10;
-    ' ntl / ntlx solve nct.sf(t.isf(alpha / 2, n), n, lambda) = q with brentq.
+    ' ntl / ntlx solve nct.sf(t.isf(alpha / 2, n), n, lambda) = q with brentq; for n = 200 and
+    ' q = 0.2, 1.1237337.
     <Fact>
     Public Sub S17_NoncentralT()
         Dim q, lambda As Double
@@ -18,6 +19,8 @@ Public Class DistributionTests
         Assert.Equal(0.58610926, q, 0.0002)
         Assert.Equal(0, StatLib.ntl(0.05, 0.5, 2, 0.0000000001, lambda))
         Assert.Equal(3.6285354, lambda, 0.000001)
+        Assert.Equal(0, StatLib.ntl(0.05, 0.2, 200, 0.000001, lambda))
+        Assert.Equal(1.1237337, lambda, 0.000001)
         StatLib.ntlx(0.05, 0.8, 10, 0.000000000001, lambda)
         Assert.Equal(3.109971, lambda, 0.001)
     End Sub
@@ -97,6 +100,12 @@ Public Class DistributionTests
         StatLib.bicix(0.025, 10, 3, p, pl, pu)
         Assert.Equal(0.0653494, pl, 0.0000001)
         Assert.Equal(0.6528046, pu, 0.0000001)
+        ' x = 0 and x = n: the limit on that side is 0 or 1; beta.ppf(0.95, 1, 10) = 0.2588656.
+        StatLib.bici(0.05, 10, 0, p, pl, pu)
+        Assert.Equal(0.0, pl)
+        Assert.Equal(0.2588656, pu, 0.0000001)
+        StatLib.bicix(0.05, 10, 10, p, pl, pu)
+        Assert.Equal(1.0, pu)
     End Sub
 
     ' S19 checks: n < 1 leaves both intervals at zero.

@@ -50,6 +50,13 @@ Public Class StatTestsTests
         Assert.Equal(7.360020, x2, 0.000001)
         Assert.Equal(0.025223, p, 0.000001)
         Assert.Equal("*", g)
+        ' An empty third row makes the covariance singular: x2 = 0, p = 0 and no judge.
+        Dim e(3, 2, 1) As Integer
+        e(1, 1, 1) = 3 : e(1, 2, 1) = 1 : e(2, 1, 1) = 1 : e(2, 2, 1) = 4
+        StatLib.CMH2test(e, 3, 2, 1, 0, Nothing, x2, p, g)
+        Assert.Equal(0.0, x2)
+        Assert.Equal(0.0, p)
+        Assert.Equal("", g)
     End Sub
 
     ' kwtest: scipy kruskal H = 7.118644, p = 0.028458. kwtestc: the counts expanded, scipy
@@ -118,6 +125,14 @@ Public Class StatTestsTests
         Assert.Equal(0.129695, p, 0.000001)
         Assert.Equal(1.420599, wc, 0.000001)
         Assert.Equal(0.155433, pc, 0.000001)
+        ' 1 .. 700 against 101.5 .. 800.5: scipy mannwhitneyu (asymptotic) p = 5.950469e-18.
+        Dim a(700), b(700) As Double
+        For i = 1 To 700
+            a(i) = i
+            b(i) = i + 100.5
+        Next
+        StatLib.wtest(a, 700, b, 700, 0.000000001, wa, wb, w, p, g, wc, pc, gc)
+        Assert.Equal(5.950469E-18, p, 1.0E-24)
     End Sub
 
     ' Each check leaves the probabilities 0: an empty sample (wexact, wtest), not 2 rows or fewer
