@@ -1,13 +1,13 @@
 Imports Xunit
 
-' Jobs S17-S26: distributions. References from scipy.stats / scipy.special unless noted.
+' Distributions. References from scipy.stats / scipy.special unless noted.
 Public Class DistributionTests
 
-    ' S17: power of the one-sided 5% t test, scipy nct.sf(t.isf(0.05, n), n, 2) for n = 1, 2, 10;
+    ' Power of the one-sided 5% t test, scipy nct.sf(t.isf(0.05, n), n, 2) for n = 1, 2, 10;
     ' ntl / ntlx solve nct.sf(t.isf(alpha / 2, n), n, lambda) = q with brentq; for n = 200 and
     ' q = 0.2, 1.1237337.
     <Fact>
-    Public Sub S17_NoncentralT()
+    Public Sub NoncentralT()
         Dim q, lambda As Double
         StatLib.ntq(0.05, 1, 2.0, 0.000000000001, q)
         Assert.Equal(0.24668989, q, 0.0000005)
@@ -25,12 +25,12 @@ Public Class DistributionTests
         Assert.Equal(3.109971, lambda, 0.001)
     End Sub
 
-    ' S18: hypergeom.cdf / sf; lpfact(10, 3) = log(10 * 9 * 8). hgpx / hgqx are approximations
+    ' hypergeom.cdf / sf; lpfact(10, 3) = log(10 * 9 * 8). hgpx / hgqx are approximations
     ' of hypergeom.cdf(5, 50, 20, 15) = 0.379819 and hypergeom.sf(8, 50, 20, 15) = 0.058293;
     ' at x = min(n, mm) the upper tail is P(X = 15) = 6.9e-9. The score intervals are the
     ' formulas evaluated by hand with z = 1.959964 and z^2 (nn - n) / (nn - 1).
     <Fact>
-    Public Sub S18_Hypergeometric()
+    Public Sub Hypergeometric()
         Dim p, q, pl, pu As Double
         StatLib.hgp(10, 4, 3, 1, p)
         Assert.Equal(2.0 / 3.0, p, 0.000000001)
@@ -55,12 +55,12 @@ Public Class DistributionTests
         Assert.Equal(0.4716673, pu, 0.000001)
     End Sub
 
-    ' S18: brute force over m = 0..nn: pu = least m / nn with hypergeom.cdf(x, nn, m, n) <= 0.025,
+    ' Brute force over m = 0..nn: pu = least m / nn with hypergeom.cdf(x, nn, m, n) <= 0.025,
     ' pl = greatest m / nn with hypergeom.sf(x - 1, nn, m, n) <= 0.025.
     <Theory>
     <InlineData(150, 12, 10, 0.52666667, 0.98)>
     <InlineData(30, 5, 4, 0.3, 1.0)>
-    Public Sub S18_HypergeometricInterval(nn As Integer, n As Integer, x As Integer, lower As Double, upper As Double)
+    Public Sub HypergeometricInterval(nn As Integer, n As Integer, x As Integer, lower As Double, upper As Double)
         Dim p, pl, pu As Double
         StatLib.hgci(0.025, nn, n, x, p, pl, pu)
         Assert.Equal(x / n, p, 0.000000001)
@@ -68,10 +68,10 @@ Public Class DistributionTests
         Assert.Equal(upper, pu, 0.0000001)
     End Sub
 
-    ' S18 checks: nn <= n or nn <= mm give return 1 and 0; n < 1 or nn < 1 give zero limits; an
+    ' Checks: nn <= n or nn <= mm give return 1 and 0; n < 1 or nn < 1 give zero limits; an
     ' empty partial factorial is 0.
     <Fact>
-    Public Sub S18_HypergeometricChecks()
+    Public Sub HypergeometricChecks()
         Dim p As Double = -1, q As Double = -1, pl As Double = -1, pu As Double = -1
         Assert.Equal(1, StatLib.hgp(10, 3, 10, 1, p))
         Assert.Equal(0.0, p)
@@ -86,11 +86,11 @@ Public Class DistributionTests
         Assert.Equal(0.0, StatLib.lpfact(0, 3))
     End Sub
 
-    ' S19: binom.sf(2, 10, 0.3); exact limits beta.ppf(0.025, 3, 8) and beta.isf(0.025, 4, 7);
+    ' binom.sf(2, 10, 0.3); exact limits beta.ppf(0.025, 3, 8) and beta.isf(0.025, 4, 7);
     ' bicix: Paulson's cube-root F point ((c1 c2 + z sqrt(c1^2 a2 + c2^2 a1 - a1 a2 z^2)) /
     ' (c2^2 - a2 z^2))^3, a = 2 / (9 df), c = 1 - a, evaluated by hand.
     <Fact>
-    Public Sub S19_Binomial()
+    Public Sub Binomial()
         Dim q, p, pl, pu As Double
         StatLib.biq(3, 10, 0.3, q)
         Assert.Equal(0.6172172, q, 0.0000001)
@@ -108,9 +108,9 @@ Public Class DistributionTests
         Assert.Equal(1.0, pu)
     End Sub
 
-    ' S19 checks: n < 1 leaves both intervals at zero.
+    ' Checks: n < 1 leaves both intervals at zero.
     <Fact>
-    Public Sub S19_BinomialChecks()
+    Public Sub BinomialChecks()
         Dim p As Double = -1, pl As Double = -1, pu As Double = -1
         StatLib.bici(0.025, 0, 0, p, pl, pu)
         Assert.Equal(0.0, pu)
@@ -119,9 +119,9 @@ Public Class DistributionTests
         Assert.Equal(0.0, pu)
     End Sub
 
-    ' S20: multivariate_normal(cov [[1, .3], [.3, 1]]).cdf of the negated limits; special.owens_t.
+    ' multivariate_normal(cov [[1, .3], [.3, 1]]).cdf of the negated limits; special.owens_t.
     <Fact>
-    Public Sub S20_BivariateNormal()
+    Public Sub BivariateNormal()
         Dim q, p As Double
         StatLib.lq(-1.2, -0.4, 0.3, q)
         Assert.Equal(0.6029235, q, 0.0000001)
@@ -133,9 +133,9 @@ Public Class DistributionTests
         Assert.Equal(-0.1415806, StatLib.tfunc2(0.5, -2.0), 0.0000001)
     End Sub
 
-    ' S21: t.sf(2, 10), t.sf(2, 4) (real df), t.isf(0.05, 10) and t.isf(0.95, 10).
+    ' t.sf(2, 10), t.sf(2, 4) (real df), t.isf(0.05, 10) and t.isf(0.95, 10).
     <Fact>
-    Public Sub S21_StudentT()
+    Public Sub StudentT()
         Dim q, t As Double
         StatLib.tq(10, 2.0, q)
         Assert.Equal(0.036694017, q, 0.000000001)
@@ -151,10 +151,10 @@ Public Class DistributionTests
         Assert.Equal(1.812461, t, 0.001)
     End Sub
 
-    ' S22: chi2.sf, chi2.pdf and chi2.isf; x2q2 / x2pnt2 take real df. Checks: x2qx with n = 0
+    ' chi2.sf, chi2.pdf and chi2.isf; x2q2 / x2pnt2 take real df. Checks: x2qx with n = 0
     ' gives 0, x2q at x2 = 0 gives 1.
     <Fact>
-    Public Sub S22_ChiSquare()
+    Public Sub ChiSquareDistribution()
         Dim q, dens, x2 As Double
         StatLib.x2q(10, 18.3, q, dens)
         Assert.Equal(0.0501090614, q, 0.000000001)
@@ -179,9 +179,9 @@ Public Class DistributionTests
         Assert.Equal(1.0, q)
     End Sub
 
-    ' S23: f.sf(3, 4, 10) and f.isf(0.05, 4, 10).
+    ' f.sf(3, 4, 10) and f.isf(0.05, 4, 10).
     <Fact>
-    Public Sub S23_F()
+    Public Sub FDistribution()
         Dim q, f As Double
         StatLib.fq(4, 10, 3.0, q)
         Assert.Equal(0.0723232223, q, 0.000000001)
@@ -189,10 +189,10 @@ Public Class DistributionTests
         Assert.Equal(3.478049691, f, 0.0000001)
     End Sub
 
-    ' S24: special.betainc; bp(na, nb) is beta(na / 2, nb / 2): beta.cdf / pdf / ppf at (1.5, 2).
+    ' special.betainc; bp(na, nb) is beta(na / 2, nb / 2): beta.cdf / pdf / ppf at (1.5, 2).
     ' Check: bpnt with na < 1 gives 0.
     <Fact>
-    Public Sub S24_Beta()
+    Public Sub BetaDistribution()
         Dim p, d, x As Double
         StatLib.ibeta(3.0, 4.0, 0.5, p, d)
         Assert.Equal(0.65625, p, 0.000000001)
@@ -207,10 +207,10 @@ Public Class DistributionTests
         Assert.Equal(0.0, x)
     End Sub
 
-    ' S25: special.gamma, gammaln, gammaincc and stats.gamma.pdf. Check: igamm returns 1 when
+    ' special.gamma, gammaln, gammaincc and stats.gamma.pdf. Check: igamm returns 1 when
     ' 500 terms are not enough (x = 400).
     <Fact>
-    Public Sub S25_Gamma()
+    Public Sub GammaFunctions()
         Dim q, d As Double
         Assert.Equal(3.32335097, StatLib.gamma(3.5), 0.00000001)
         Assert.Equal(2.04855564, StatLib.lgamm(4.2), 0.00000001)
@@ -221,9 +221,9 @@ Public Class DistributionTests
         Assert.Equal(1, StatLib.igamm(1.0, 400.0, q, d))
     End Sub
 
-    ' S26: norm.sf and norm.isf.
+    ' norm.sf and norm.isf.
     <Fact>
-    Public Sub S26_Normal()
+    Public Sub NormalDistribution()
         Dim q, u As Double
         StatLib.nq(1.5, q)
         Assert.Equal(0.0668072013, q, 0.000000001)

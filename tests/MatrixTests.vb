@@ -16,9 +16,9 @@ Public Class MatrixTests
         Return a
     End Function
 
-    ' M1: numpy.linalg.eig gives 4.8100302961 +- 2.8719477168i and 8.3799394077; A z = w z checked.
+    ' numpy.linalg.eig gives 4.8100302961 +- 2.8719477168i and 8.3799394077; A z = w z checked.
     <Fact>
-    Public Sub M1_EigenGeneralMatrix()
+    Public Sub EigenGeneralMatrix()
         Dim a = Mat("4 -2 1; 3 6 -4; 2 1 8")
         Dim wr(3), wi(3), zr(3, 3), zi(3, 3) As Double, ier As Integer = -1
         MatrixLib.eigen(3, CType(a.Clone(), Double(,)), wr, wi, zr, zi, ier)
@@ -45,12 +45,12 @@ Public Class MatrixTests
         Next
     End Sub
 
-    ' M2: eigenvalues of I + J (n + 1, then 1s) and of diag(1, 1, 5) by hand; A v = e v and
+    ' Eigenvalues of I + J (n + 1, then 1s) and of diag(1, 1, 5) by hand; A v = e v and
     ' V'V = I from the definition. Close eigenvalues need a fresh start vector and Gram-Schmidt.
     <Theory>
     <InlineData("2 1 1 1 1 1; 1 2 1 1 1 1; 1 1 2 1 1 1; 1 1 1 2 1 1; 1 1 1 1 2 1; 1 1 1 1 1 2", 6, "7 1 1 1 1 1")>
     <InlineData("1 0 0; 0 1 0; 0 0 5", -3, "1 1 5")>
-    Public Sub M2_EigrsSymmetric(s As String, ne As Integer, ev As String)
+    Public Sub EigrsSymmetric(s As String, ne As Integer, ev As String)
         Dim a = Mat(s), n = UBound(a, 1), ier As Integer
         Dim e(n), v(n, n) As Double
         MatrixLib.eigrs(CType(a.Clone(), Double(,)), n, ne, n, 0.000000000001, e, v, ier)
@@ -69,10 +69,10 @@ Public Class MatrixTests
         Next
     End Sub
 
-    ' M2: with eps = 1e-4 the eigenvalues are rough, and the second inverse-iteration step still
+    ' With eps = 1e-4 the eigenvalues are rough, and the second inverse-iteration step still
     ' brings the vectors of tridiagonal [4 1; 1 3 1; 1 2 1; 1 1] to numpy.linalg.eigh's.
     <Fact>
-    Public Sub M2_EigrsVectorsFromRoughEigenvalues()
+    Public Sub EigrsVectorsFromRoughEigenvalues()
         Dim a = Mat("4 1 0 0; 1 3 1 0; 0 1 2 1; 0 0 1 1"), ier As Integer
         Dim e(4), v(4, 4) As Double
         MatrixLib.eigrs(a, 4, 4, 4, 0.0001, e, v, ier)
@@ -86,9 +86,9 @@ Public Class MatrixTests
         Next
     End Sub
 
-    ' M3: det by cofactors 2 (12 - 2) + 1 (4 - 0) = 24; rows 1, 2 of the second are dependent.
+    ' Det by cofactors 2 (12 - 2) + 1 (4 - 0) = 24; rows 1, 2 of the second are dependent.
     <Fact>
-    Public Sub M3_DeterminantFullPivoting()
+    Public Sub DeterminantFullPivoting()
         Dim det As Double
         MatrixLib.dmgt(Mat("2 -1 0; 1 3 2; 0 1 4"), 3, det)
         Assert.Equal(24.0, det, 0.000000001)
@@ -96,9 +96,9 @@ Public Class MatrixTests
         Assert.Equal(0.0, det)
     End Sub
 
-    ' M4: y = 2 A x + 3 y and A'(1, 1, 1) by hand; band matrix diag 2, super 1, sub 4 times (1, 2, 3).
+    ' y = 2 A x + 3 y and A'(1, 1, 1) by hand; band matrix diag 2, super 1, sub 4 times (1, 2, 3).
     <Fact>
-    Public Sub M4_MatrixVectorGeneralAndBand()
+    Public Sub MatrixVectorGeneralAndBand()
         Dim a = Mat("1 2; 3 4; 5 6")
         Dim y() As Double = {0, 1, 1, 1}
         MatrixLib.dgemv("N"c, 3, 2, 2.0, a, {0, 2.0, 1.0}, 1, 3.0, y, 1)
@@ -112,9 +112,9 @@ Public Class MatrixTests
         Assert.Equal({0, 4.0, 11.0, 14.0}, yb)
     End Sub
 
-    ' M5: C = A B + C with A 2x3, B 3x2 (m, k, n = 2, 3, 2) and A' B', by hand.
+    ' C = A B + C with A 2x3, B 3x2 (m, k, n = 2, 3, 2) and A' B', by hand.
     <Fact>
-    Public Sub M5_MatrixMatrix()
+    Public Sub MatrixMatrix()
         Dim c = Mat("1 1; 1 1")
         MatrixLib.dgemm("n"c, "n"c, 2, 3, 2, 1.0, Mat("1 2 3; 4 5 6"), Mat("1 0; 0 1; 1 1"), 1.0, c)
         Assert.Equal(Mat("5 6; 11 12"), c)
@@ -122,9 +122,9 @@ Public Class MatrixTests
         Assert.Equal(Mat("8 10; 20 22"), c)
     End Sub
 
-    ' M6: inverses from the adjugate: det -7 for the general matrix, det 67 for the symmetric one.
+    ' Inverses from the adjugate: det -7 for the general matrix, det 67 for the symmetric one.
     <Fact>
-    Public Sub M6_Inverses()
+    Public Sub Inverses()
         Dim ier As Integer = -1
         Dim g = Mat("0 2 1; 1 1 0; 3 0 2"), gi = Mat("-2 4 1; 2 3 -1; 3 -6 2")
         MatrixLib.luinv(g, 3, 0.000000001, ier)
@@ -140,14 +140,14 @@ Public Class MatrixTests
         Next
     End Sub
 
-    ' M7: singular values, rank and pinv from numpy.linalg (svd, matrix_rank, pinv); U S V' = A.
+    ' Singular values, rank and pinv from numpy.linalg (svd, matrix_rank, pinv); U S V' = A.
     <Theory>
     <InlineData("1 2; 3 4; 5 6", "9.5255180916 0.5143005807", 2, "-1.333333333333 -0.333333333333 0.666666666667; 1.083333333333 0.333333333333 -0.416666666667")>
     <InlineData("0 1; 1 0", "1 1", 2, "0 1; 1 0")>
     <InlineData("0 1; 0 1", "1.4142135624 0", 1, "0 0; 0.5 0.5")>
     <InlineData("1 1 0; 0 1e-20 1; 0 0 1", "1.4142135624 1.4142135624 5e-21", 2, "0.5 0 0; 0.5 0 0; 0 0.5 0.5")>
     <InlineData("1e-17 0; 0 3", "3 1e-17", 1, "0 0; 0 0.333333333333")>
-    Public Sub M7_SvdAndGeneralizedInverse(s As String, sv As String, rank As Integer, pinv As String)
+    Public Sub SvdAndGeneralizedInverse(s As String, sv As String, rank As Integer, pinv As String)
         Dim a = Mat(s), u = Mat(s), m = UBound(a, 1), n = UBound(a, 2)
         Dim d(n), v(n, n), g(n, m) As Double, nrank, ier As Integer
         MatrixLib.svdec(u, m, n, -1.0, 1, d, v, nrank, ier)
@@ -187,7 +187,7 @@ Public Class MatrixTests
     <InlineData("svdec n", 9001)>
     <InlineData("ginv m", 9000)>
     <InlineData("ginv n", 9000)>
-    Public Sub M_ErrorReturns(which As String, expected As Integer)
+    Public Sub ErrorReturns(which As String, expected As Integer)
         Dim a = Mat("1 2; 2 4"), ier As Integer = 0, nrank As Integer
         Dim d(2), v(2, 2), g(2, 2), e(2) As Double
         Select Case which

@@ -14,9 +14,9 @@ Public Class MaxtTests
         IntegLib.laupw()
     End Sub
 
-    ' S1: reference from the bivariate t (rho = 0.5, 9 df) integrated in scipy.
+    ' Reference from the bivariate t (rho = 0.5, 9 df) integrated in scipy.
     <Fact>
-    Public Sub S1_MaxtTestFindsLargestSplit()
+    Public Sub MaxtTestFindsLargestSplit()
         Dim tmax, p As Double, imax As Integer, g As String = ""
         StatLib.maxttest(Groups, Fours, 3, 4, tmax, imax, p, g)
         Assert.Equal(7.035624, tmax, 0.000001)
@@ -25,9 +25,9 @@ Public Class MaxtTests
         Assert.Equal("***", g)
     End Sub
 
-    ' S2: slb(i) = difference - se * 2.179834 (scipy's 5% point); slb(3) = (2 slb1 + 2 slb2) / 3.
+    ' slb(i) = difference - se * 2.179834 (scipy's 5% point); slb(3) = (2 slb1 + 2 slb2) / 3.
     <Fact>
-    Public Sub S2_SimultaneousLowerBounds()
+    Public Sub SimultaneousLowerBounds()
         Dim tmax, p As Double, imax As Integer, g As String = ""
         Dim slb(3) As Double
         StatLib.maxttestSLB(Groups, Fours, 3, 4, tmax, imax, slb, p, g)
@@ -37,9 +37,9 @@ Public Class MaxtTests
         Assert.Equal(7.035624, tmax, 0.000001)
     End Sub
 
-    ' S4: with two groups maxtq is Student's one-sided tail on sum(mx) - 2 df.
+    ' With two groups maxtq is Student's one-sided tail on sum(mx) - 2 df.
     <Fact>
-    Public Sub S4_MaxtDistributionSigmaEstimated()
+    Public Sub MaxtDistributionSigmaEstimated()
         Dim q, t As Double
         StatLib.maxtq(1.0, 2, {0, 5, 7}, 0.00001, q)
         Assert.Equal(0.1704466, q, 0.000005)
@@ -47,9 +47,9 @@ Public Class MaxtTests
         Assert.Equal(2.179834, t, 0.0001)
     End Sub
 
-    ' S5: maxtq2 is the bivariate normal tail (rho = 0.5); with two groups maxtpnt2 is z(0.95).
+    ' maxtq2 is the bivariate normal tail (rho = 0.5); with two groups maxtpnt2 is z(0.95).
     <Fact>
-    Public Sub S5_MaxtDistributionSigmaKnown()
+    Public Sub MaxtDistributionSigmaKnown()
         Dim q, u As Double
         StatLib.maxtq2(2.0, 3, Fours, q)
         Assert.Equal(0.04144732, q, 0.000005)

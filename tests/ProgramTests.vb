@@ -12,7 +12,7 @@ Public Class ProgramTests
         For Each f In IO.Directory.GetFiles(dataDir)
             IO.File.Delete(f)
         Next
-        IO.File.WriteAllText(IO.Path.Combine(dataDir, "p1case.dat"),
+        IO.File.WriteAllText(IO.Path.Combine(dataDir, "groups.dat"),
             "3" & vbLf & "10.1" & vbTab & "11.2" & vbTab & "9.8" & vbTab & "10.5" & vbLf &
             "11.0" & vbTab & "12.1" & vbTab & "11.5" & vbTab & "12.0" & vbLf &
             "13.2" & vbTab & "12.8" & vbTab & "13.9" & vbTab & "14.1" & vbLf)
@@ -30,11 +30,11 @@ Public Class ProgramTests
             Console.SetIn(oldIn)
             Console.SetOut(oldOut)
         End Try
-        Return IO.Path.Combine(dataDir, "p1case.TXT")
+        Return IO.Path.Combine(dataDir, "groups.TXT")
     End Function
 
     <Fact>
-    Public Sub P1_ReportOfMaxAccTTest()
+    Public Sub ReportOfMaxAccTTest()
         Dim report = IO.File.ReadAllText(RunMain("1"))
         Assert.Contains(" Mean    10.400    11.650    13.500", report)
         Assert.Contains(" S.D.     0.606     0.507     0.606", report)
@@ -48,7 +48,7 @@ Public Class ProgramTests
     <Theory>
     <InlineData("a")>
     <InlineData("2")>
-    Public Sub P1_WrongEntryWritesNoReport(entry As String)
+    Public Sub WrongEntryWritesNoReport(entry As String)
         Assert.False(IO.File.Exists(RunMain(entry)))
     End Sub
 

@@ -1,12 +1,12 @@
 Imports Xunit
 
-' Jobs S7-S16. Reference values from scipy.stats, from brute-force enumeration of all arrangements
+' Statistical tests. Reference values from scipy.stats, from brute-force enumeration of all arrangements
 ' (Python, itertools) or by hand; arrays are 1-based with element 0 unused.
 Public Class StatTestsTests
 
     ' scipy linregress: slope 0.6, intercept 2.2, r^2 0.6.
     <Fact>
-    Public Sub S7_RegFitsLeastSquaresLine()
+    Public Sub RegFitsLeastSquaresLine()
         Dim a, b, rr As Double
         StatLib.reg({0, 1, 2, 3, 4, 5}, {0, 2, 4, 5, 4, 5}, 5, a, b, rr)
         Assert.Equal(0.6, a, 0.0000001)
@@ -18,7 +18,7 @@ Public Class StatTestsTests
     ' scores the mean-score statistic is (N - 1) * SS(between groups) / SS(total) = 1.773099,
     ' chi-square 2 df p = 0.412075.
     <Fact>
-    Public Sub S8_RacovWithThreeGroups()
+    Public Sub RacovWithThreeGroups()
         Dim a, b, x2, p As Double, ii, jj As Integer, d As String = ""
         Dim nx(,) As Integer = Nothing, gs() As String = Nothing, rs() As Double = Nothing
         StatLib.racov({0, 1, 2, 3, 4, 5, 6, 7, 8, 9}, {0, 2, 1, 4, 3, 7, 5, 6, 9, 8},
@@ -35,7 +35,7 @@ Public Class StatTestsTests
     ' 3 x 3 x 2 table, midrank scores (isc = 1): G' V^-1 G from the textbook formula in numpy,
     ' V = sum n^2 / (n - 1) * v * (diag(p) - p p'), which reproduces scipy's kruskal on one stratum.
     <Fact>
-    Public Sub S9_CMH2testThreeRowsTwoStrata()
+    Public Sub CMH2testThreeRowsTwoStrata()
         Dim t = {{{3, 2, 1}, {1, 3, 2}, {0, 2, 4}}, {{4, 1, 1}, {2, 2, 2}, {1, 2, 3}}}
         Dim nx(3, 3, 2) As Integer
         For l = 1 To 2
@@ -63,7 +63,7 @@ Public Class StatTestsTests
     ' kruskal H = 2.774989, p = 0.249700. kwexact: 12 of the 560 arrangements reach the observed
     ' sum of R^2 / n (brute force).
     <Fact>
-    Public Sub S10_KruskalWallis()
+    Public Sub KruskalWallis()
         Dim h, p As Double, g As String = ""
         Dim d()() As Double = {Nothing, New Double() {0, 1, 2, 2}, New Double() {0, 3, 4, 5, 5}, New Double() {0, 6, 7}}
         StatLib.kwtest(d, 3, {0, 3, 4, 2}, 0.000000001, h, p, g)
@@ -84,7 +84,7 @@ Public Class StatTestsTests
     ' values (kwtest); fewer than 2 rows or columns, an empty row or column (kwtestc); fewer than 2
     ' groups or an empty group (kwexact).
     <Fact>
-    Public Sub S10_ChecksReturnZero()
+    Public Sub KruskalWallisChecksReturnZero()
         Dim h, p As Double, g As String = ""
         Dim d()() As Double = {Nothing, New Double() {0, 1, 2}, New Double() {0, 3}}
         StatLib.kwtest(d, 1, {0, 2}, 0.000000001, h, p, g) : Assert.Equal(0.0, p)
@@ -105,7 +105,7 @@ Public Class StatTestsTests
     ' sum <= 73.5 (brute force). wtest: scipy mannwhitneyu (asymptotic), z = 1.515306 p = 0.129695,
     ' with continuity z = 1.420599 p = 0.155433.
     <Fact>
-    Public Sub S11_WilcoxonRankSum()
+    Public Sub WilcoxonRankSum()
         Dim p1, p2 As Double
         StatLib.wexact({0, 7, 8}, 2, {0, 1, 2, 3, 4, 5, 6}, 6, 0.000000001, p1, p2)
         Assert.Equal(1.0 / 28.0, p1, 0.0000001)
@@ -138,7 +138,7 @@ Public Class StatTestsTests
     ' Each check leaves the probabilities 0: an empty sample (wexact, wtest), not 2 rows or fewer
     ' than 2 columns (wexactc), every value tied (wtest).
     <Fact>
-    Public Sub S11_ChecksReturnZero()
+    Public Sub WilcoxonChecksReturnZero()
         Dim p1, p2 As Double
         StatLib.wexact({0, 1.0}, 1, {0.0}, 0, 0.000000001, p1, p2) : Assert.Equal(0.0, p2)
         StatLib.wexactc({{0, 0, 0}, {0, 1, 2}, {0, 3, 4}, {0, 5, 6}}, 3, 2, p1, p2) : Assert.Equal(0.0, p2)
@@ -154,7 +154,7 @@ Public Class StatTestsTests
     ' smaller signed-rank sum is 1.5, and 3 of the 2^6 sign patterns give at most that (brute
     ' force). All differences of one sign: only the extreme pattern, 1/2^3. No difference: 0.
     <Fact>
-    Public Sub S12_WilcoxonSignedRankExact()
+    Public Sub WilcoxonSignedRankExact()
         Dim p1, p2 As Double
         StatLib.wpexact({0, 1, 2, 3, 4, 5, 6, 7}, {0, 3, 1, 6, 4, 9, 8, 8}, 7, 0.000000001, p1, p2)
         Assert.Equal(3.0 / 64.0, p1, 0.0000001)
@@ -173,7 +173,7 @@ Public Class StatTestsTests
     ' two-sided p = 0.032253) and ttestw the rank test (scipy mannwhitneyu with continuity,
     ' p = 0.010411, z = 2.561868).
     <Fact>
-    Public Sub S13_TwoSampleTests()
+    Public Sub TwoSampleTests()
         Dim a = {0, 2.0, 4, 4, 5}, b = {0, 1.0, 3, 6, 7, 9, 10}
         Dim t, p, f, pf, z, pz As Double, g As String = "", gf As String = "", gz As String = ""
         StatLib.ttest(a, 4, b, 6, t, p, g)
@@ -203,7 +203,7 @@ Public Class StatTestsTests
 
     ' Fewer than two values in a sample: every output stays 0.
     <Fact>
-    Public Sub S13_TooFewValuesGiveZeros()
+    Public Sub TooFewValuesGiveZeros()
         Dim a = {0, 1.0}, b = {0, 1.0, 2, 3}
         Dim t, p, f, pf, z, pz As Double, g As String = "", gf As String = "", gz As String = ""
         StatLib.ttest(a, 1, b, 3, t, p, g) : Assert.Equal(0.0, p)
@@ -215,7 +215,7 @@ Public Class StatTestsTests
     ' scipy chi2_contingency: 2 x 3 without correction X2 = 4.438658, p = 0.108682; 2 x 2 X2 =
     ' 6.149020, p = 0.013148, Yates X2 = 4.517647, p = 0.033547. One row: outputs stay 0.
     <Fact>
-    Public Sub S14_ChiSquareIndependence()
+    Public Sub ChiSquareIndependence()
         Dim x2, p, x2c, pc As Double
         StatLib.x2test({{0, 0, 0, 0}, {0, 10, 5, 8}, {0, 4, 9, 12}}, 2, 3, x2, p)
         Assert.Equal(4.438658, x2, 0.000001)
@@ -232,7 +232,7 @@ Public Class StatTestsTests
     ' scipy rankdata {5, 3, 9, 5} = 2.5, 1, 4, 2.5; {2, 4, 4, 4, 5, 5, 7, 9}: mean 5, sd sqrt(32/7),
     ' se sd / sqrt(8); one value: sd = se = 0.
     <Fact>
-    Public Sub S15_RankAndMeanSD()
+    Public Sub RankAndMeanSD()
         Dim r(4) As Double
         StatLib.rank({0, 5, 3, 9, 5}, 4, 0.000000001, r)
         Assert.Equal({0, 2.5, 1, 4, 2.5}, r)
@@ -251,7 +251,7 @@ Public Class StatTestsTests
     <InlineData(0.01, "**")>
     <InlineData(0.05, "*")>
     <InlineData(0.0500001, "NS")>
-    Public Sub S15_JudgeqThresholds(q As Double, expected As String)
+    Public Sub JudgeqThresholds(q As Double, expected As String)
         Dim g As String = ""
         StatLib.judgeq(q, g)
         Assert.Equal(expected, g)
@@ -261,7 +261,7 @@ Public Class StatTestsTests
     ' ttest_ind_from_stats t = 1.792983 (16 df), p / 2 = 0.045950; Welch t = 1.903467, df =
     ' 14.698045, p / 2 = 0.038374. A zero sd gives f = 0 and p = 0.
     <Fact>
-    Public Sub S16_TestsFromSummaryStatistics()
+    Public Sub TestsFromSummaryStatistics()
         Dim n1, n2, n As Integer, f, p, h, d As Double
         StatLib.fcp(8, 10, 2.0, 3.5, n1, n2, f, p)
         Assert.Equal(9, n1)

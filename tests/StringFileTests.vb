@@ -20,19 +20,19 @@ Public Class StringFileTests
         Return path
     End Function
 
-    ' T1: Shift_JIS bytes of "日本語abc" by Python's shift_jis codec: 9 bytes, kanji 2 each.
+    ' Shift_JIS bytes of "日本語abc" by Python's shift_jis codec: 9 bytes, kanji 2 each.
     <Fact>
-    Public Sub T1_ShiftJisByteLengthAndCuts()
+    Public Sub ShiftJisByteLengthAndCuts()
         Assert.Equal(9, StringLib.LenB("日本語abc"))
         Assert.Equal("日本", StringLib.LeftB("日本語abc", 4))
         Assert.Equal("語abc", StringLib.RightB("日本語abc", 5))
         Assert.Equal("本語", StringLib.MidB("日本語abc", 3, 4))
     End Sub
 
-    ' T2: hand counts, ANK (incl. half-width kana, 1 byte in Shift_JIS by Python) 1, others 2;
+    ' Hand counts, ANK (incl. half-width kana, 1 byte in Shift_JIS by Python) 1, others 2;
     ' MidA's Start counts bytes from zero.
     <Fact>
-    Public Sub T2_AnkWidthCutsAndPadding()
+    Public Sub AnkWidthCutsAndPadding()
         Assert.Equal(1, StringLib.LenC("ｱ"c))
         Assert.Equal(2, StringLib.LenC("日"c))
         Assert.Equal(3, StringLib.LenA("ｱｲｳ"))
@@ -50,16 +50,16 @@ Public Class StringFileTests
     End Sub
 
     <Fact>
-    Public Sub T2_ByteLenBelowOneGivesEmpty()
+    Public Sub ByteLenBelowOneGivesEmpty()
         Assert.Equal("", StringLib.LeftA("abc", 0))
         Assert.Equal("", StringLib.RightA("abc", 0))
         Assert.Equal("", StringLib.MidA("abc", 0, 0))
         Assert.Equal("", StringLib.MidA2("abc", 0, 0))
     End Sub
 
-    ' T3: hand values; full-width digits read as ASCII ones, NumberStr drops the fraction.
+    ' Hand values; full-width digits read as ASCII ones, NumberStr drops the fraction.
     <Fact>
-    Public Sub T3_ParseNumbers()
+    Public Sub ParseNumbers()
         Assert.Equal(1234, StringLib.atoi("１,２３４"))
         Assert.Equal(12L, StringLib.atol("12.7"))
         Assert.Equal(150.0F, StringLib.atof("1.5e2"))
@@ -69,9 +69,9 @@ Public Class StringFileTests
         Assert.Equal("1.5e3", StringLib.NumberStr2("１．５Ｅ＋３"))
     End Sub
 
-    ' T4: hand-padded texts; too wide gives Leng asterisks.
+    ' Hand-padded texts; too wide gives Leng asterisks.
     <Fact>
-    Public Sub T4_FixedWidthNumberText()
+    Public Sub FixedWidthNumberText()
         Assert.Equal("   42", StringLib.itoa(42, 5))
         Assert.Equal("*****", StringLib.ltoa(123456789012L, 5))
         Assert.Equal("   ", StringLib.itob(0, 3))
@@ -82,14 +82,14 @@ Public Class StringFileTests
         Assert.Equal("***", StringLib.dtoa(2.5, 3, 3))
     End Sub
 
-    ' T5: 5 = binary 101, lowest bit first over 4 bits.
+    ' 5 = binary 101, lowest bit first over 4 bits.
     <Fact>
-    Public Sub T5_LongToBit()
+    Public Sub BitString()
         Assert.Equal("1010", StringLib.LongToBit(5, 4))
     End Sub
 
     <Fact>
-    Public Sub T6_SplitAndClean()
+    Public Sub SplitAndClean()
         Dim dat() As String = Nothing
         StringLib.vbSplit("a,,b,", ",", dat)
         Assert.Equal(New String() {"a", "", "b", ""}, dat)
@@ -100,9 +100,9 @@ Public Class StringFileTests
         Assert.False(StringLib.IsBlank(" x"))
     End Sub
 
-    ' T7: hand counts; WordSimilar("ab", "b") matches 1 of 2 cells.
+    ' Hand counts; WordSimilar("ab", "b") matches 1 of 2 cells.
     <Fact>
-    Public Sub T7_CountLocateCompare()
+    Public Sub CountLocateCompare()
         Assert.Equal(2, StringLib.CountStr("aaa", "aa"))
         Dim pos() As Integer = Nothing, n As Integer
         StringLib.CountStrEx("abcabc", "bc", pos, n)
@@ -116,7 +116,7 @@ Public Class StringFileTests
     End Sub
 
     <Fact>
-    Public Sub T8_DeleteAndExtract()
+    Public Sub DeleteAndExtract()
         Assert.Equal("abc", StringLib.DelStr("a-b-c", "-"))
         Assert.Equal("ab", StringLib.DelStrLast("abab", "ab"))
         Assert.Equal("w", StringLib.DelStrLast2("w12kg", "kg"))
@@ -129,15 +129,15 @@ Public Class StringFileTests
         Assert.Equal("", StringLib.GetStrRange("abc", "(", ")"))
     End Sub
 
-    ' F1: the program folder holds the running assemblies.
+    ' The program folder holds the running assemblies.
     <Fact>
-    Public Sub F1_AppPath()
+    Public Sub ProgramFolder()
         Assert.True(IO.File.Exists(IO.Path.Combine(FileLib.AppPath(), "maxacct.exe")))
     End Sub
 
-    ' F2: codes from the doc comments; a file held open elsewhere gives 2, a ready fixed drive 0.
+    ' Codes from the doc comments; a file held open elsewhere gives 2, a ready fixed drive 0.
     <Fact>
-    Public Sub F2_StatusChecks()
+    Public Sub StatusChecks()
         Dim f = MakeFile("a.txt"), missing = IO.Path.Combine(Tmp, "none")
         Assert.Equal(0, FileLib.CheckDrive(Tmp))
         Assert.Equal(0, FileLib.CheckFolder(Tmp))
@@ -154,25 +154,25 @@ Public Class StringFileTests
         End Using
     End Sub
 
-    ' F3: no short names here, so the long name is the path itself; "*.txt" matches two files.
+    ' No short names here, so the long name is the path itself; "*.txt" matches two files.
     <Fact>
-    Public Sub F3_LongFileName()
+    Public Sub LongFileName()
         Dim f = MakeFile("a.txt")
         MakeFile("b.txt")
         Assert.Equal(f, FileLib.GetLongFileName(f))
         Assert.Equal("", FileLib.GetLongFileName(IO.Path.Combine(Tmp, "*.txt")))
     End Sub
 
-    ' F4: _0000001.tmp is taken, so the next free name is _0000002.tmp.
+    ' _0000001.tmp is taken, so the next free name is _0000002.tmp.
     <Fact>
-    Public Sub F4_TempFileName()
+    Public Sub TempFileName()
         MakeFile("_0000001.tmp")
         Assert.Equal(IO.Path.Combine(Tmp, "_0000002.tmp"), FileLib.GetTempFileName(Tmp))
     End Sub
 
-    ' F5: folder with sub/, a.txt, b.csv, c.txt; lists are 1-based, *.txt before *.csv.
+    ' Folder with sub/, a.txt, b.csv, c.txt; lists are 1-based, *.txt before *.csv.
     <Fact>
-    Public Sub F5_Listing()
+    Public Sub Listing()
         Dim a = MakeFile("a.txt"), b = MakeFile("b.csv"), c = MakeFile("c.txt")
         IO.Directory.CreateDirectory(IO.Path.Combine(Tmp, "sub"))
         Dim list() As String = Nothing, n As Integer
@@ -192,7 +192,7 @@ Public Class StringFileTests
     End Sub
 
     <Fact>
-    Public Sub F6_CreateAndDelete()
+    Public Sub CreateAndDelete()
         Dim d = IO.Path.Combine(Tmp, "x", "y"), f = MakeFile("a.txt")
         Assert.Equal(0, FileLib.MakeFolder(d))
         Assert.True(IO.Directory.Exists(d))
@@ -203,7 +203,7 @@ Public Class StringFileTests
     End Sub
 
     <Fact>
-    Public Sub F7_CopyRenameSwap()
+    Public Sub CopyRenameSwap()
         Dim a = MakeFile("a.txt", "A"), b = IO.Path.Combine(Tmp, "b.txt"), c = IO.Path.Combine(Tmp, "c.txt")
         Assert.Equal(0, FileLib.CopyFile(a, b))
         Assert.Equal("A", IO.File.ReadAllText(b))
@@ -220,9 +220,9 @@ Public Class StringFileTests
         Assert.Equal("A", IO.File.ReadAllText(c))
     End Sub
 
-    ' F8: by hand on "/" paths.
+    ' By hand on "/" paths.
     <Fact>
-    Public Sub F8_BuildAndSplitPaths()
+    Public Sub BuildAndSplitPaths()
         Dim folder As String = Nothing, name As String = Nothing, ext As String = Nothing
         Assert.Equal("/d/a.txt", FileLib.MakePathName("/d", "a.txt"))
         Assert.Equal("/d/a.txt", FileLib.MakePathNameExt("/d", "a", "txt"))
@@ -240,17 +240,17 @@ Public Class StringFileTests
         Assert.Equal({"a", ""}, {name, ext})
     End Sub
 
-    ' F9: the first ready drive's own label names it; a label no drive has gives "".
+    ' The first ready drive's own label names it; a label no drive has gives "".
     <Fact>
-    Public Sub F9_DriveByName()
+    Public Sub DriveByName()
         Dim d = Array.Find(IO.DriveInfo.GetDrives(), Function(x) x.IsReady)
         Assert.Equal(d.Name, FileLib.GetDriveByName(d.VolumeLabel))
         Assert.Equal("", FileLib.GetDriveByName("no such label " & IO.Path.GetRandomFileName()))
     End Sub
 
-    ' F10: five bytes written, the write time set by hand.
+    ' Five bytes written, the write time set by hand.
     <Fact>
-    Public Sub F10_FileSizeAndTime()
+    Public Sub FileSizeAndTime()
         Dim f = MakeFile("a.txt", "12345"), t = New Date(2020, 1, 2, 3, 4, 5)
         IO.File.SetLastWriteTime(f, t)
         Assert.Equal(5L, FileLib.GetFileSize(f))
@@ -261,7 +261,7 @@ Public Class StringFileTests
 
     ' Checks the file routines make: blank names, missing folders and the like, with their codes.
     <Fact>
-    Public Sub F_BlankNamesAndMissingFolders()
+    Public Sub BlankNamesAndMissingFolders()
         Dim a = MakeFile("a.txt"), b = MakeFile("b.txt"), missing = IO.Path.Combine(Tmp, "none")
         Dim list() As String = Nothing, n As Integer
         Assert.False(FileLib.FileExist(" "))
