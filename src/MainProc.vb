@@ -5,20 +5,20 @@ module MainProc
         ' calculate maximal accuracy t-test
 
         Dim i, j, MNT, MXN, ItoJ() As Integer
-        Dim mu, mean, sd, aux As Double
+        Dim tmax, mean, sd, aux As Double
         Dim Sdata(,), Vdata() As Double
-        Dim mess, infn, outfn, mystring, dline, log, strN, strMean, strSD As String
+        Dim mess, infn, outfn, mystring, dline, dataFolder, strN, strMean, strSD As String
         Dim Datas() As String
         Dim Fields() As String
         Dim infile, outfile As Integer
 
         mystring = StringLib.DelStrLast(FileLib.AppPath, IO.Path.DirectorySeparatorChar)
-        ' Keeps the path up to and including its last separator, so log is a folder ending in one.
-        log = Left(mystring, InStrRev(mystring, IO.Path.DirectorySeparatorChar))
+        ' Keeps the path up to and including its last separator, so dataFolder ends in one.
+        dataFolder = Left(mystring, InStrRev(mystring, IO.Path.DirectorySeparatorChar))
         ReDim Datas(1)
         ' Datas is filled from index 1 and MNT receives the count; MNT is reused below as a group
         ' size.
-        FileLib.GetFileListWC(log, "*.dat", Datas, MNT)
+        FileLib.GetFileListWC(dataFolder, "*.dat", Datas, MNT)
         Console.WriteLine(" DATA List:")
         Console.WriteLine("")
         For i = 1 To MNT
@@ -131,13 +131,13 @@ module MainProc
         PrintLine(outfile, strSD)
         PrintLine(outfile, mess)
 
-        Dim SLB(), t As Double
-        Dim k As Integer
+        Dim SLB(), p As Double
+        Dim imax As Integer
         Dim msg As String
         msg = ""
         ReDim SLB(MXN)
         ' MNT here holds the size of the last group read.
-        StatLib.maxttestSLB(Sdata, ItoJ, MXN, MNT, mu, k, SLB, t, msg)
+        StatLib.maxttestSLB(Sdata, ItoJ, MXN, MNT, tmax, imax, SLB, p, msg)
 
         Console.WriteLine("")
 
@@ -145,9 +145,9 @@ module MainProc
             Console.WriteLine(" SLB(" & i & "," & i & ")    = " & StringLib.dtoa(SLB(i), 10, 3))
         Next
         Console.WriteLine(" SLB(Linear) = " & StringLib.dtoa(SLB(MXN), 10, 3))
-        Console.WriteLine(" max acc. t Test = " & StringLib.dtoa(mu, 10, 5))
+        Console.WriteLine(" max acc. t Test = " & StringLib.dtoa(tmax, 10, 5))
         Console.WriteLine("")
-        Console.WriteLine(" p (one-sided) = " & t & " " & msg)
+        Console.WriteLine(" p (one-sided) = " & p & " " & msg)
 
         PrintLine(outfile, "")
 
@@ -156,9 +156,9 @@ module MainProc
         Next
         PrintLine(outfile, " SLB(Linear) = " & StringLib.dtoa(SLB(MXN), 10, 3))
         PrintLine(outfile, "")
-        PrintLine(outfile, " max acc. t Test = " & StringLib.dtoa(mu, 10, 5))
+        PrintLine(outfile, " max acc. t Test = " & StringLib.dtoa(tmax, 10, 5))
         PrintLine(outfile, "")
-        PrintLine(outfile, " p (one-sided) = " & t & " " & msg)
+        PrintLine(outfile, " p (one-sided) = " & p & " " & msg)
 
         FileClose(infile)
         ' Closing the report before Notepad opens it ensures its buffered lines are written.
