@@ -61,7 +61,7 @@ Public Module StringLib
         Mask = 1
         For i = 1 To Len
             ' Bit(i) holds bit i - 1 of Var, so lower bits come first in the result.
-            H = CLng(Var And Mask)
+            H = Var And Mask
             If H = 0 Then
                 Bit(i) = "0"c
             Else
@@ -466,21 +466,21 @@ Public Module StringLib
 
         Dim i As Integer
         Dim c As Char
-        Dim Bf As Boolean
+        Dim prevWasPunc As Boolean
         Dim sb As StringBuilder
 
         sb = New StringBuilder
-        Bf = False
+        prevWasPunc = False
         For i = 0 To [Str].Length - 1
             c = [Str].Chars(i)
             ' Runs of Punc collapse to one: "a,,,b" gives "a,b".
             If c = Punc Then
-                If Bf = False Then
+                If prevWasPunc = False Then
                     sb.Append(c)
-                    Bf = True
+                    prevWasPunc = True
                 End If
             Else
-                Bf = False
+                prevWasPunc = False
                 sb.Append(c)
             End If
         Next
@@ -495,18 +495,18 @@ Public Module StringLib
 
         Dim i As Integer
         Dim c As Char
-        Dim Bf As Boolean
+        Dim inQuotes As Boolean
         Dim sb As StringBuilder
 
         sb = New StringBuilder
-        Bf = False
+        inQuotes = False
         For i = 0 To [Str].Length - 1
             c = [Str].Chars(i)
             ' Quotes only toggle the inside state and are not copied. So "a,b",c becomes a,b, then
             ' a tab, then c, and commas inside the quotes stay.
             If c = """"c Then
-                Bf = Not Bf
-            ElseIf Bf = False AndAlso c = ","c Then
+                inQuotes = Not inQuotes
+            ElseIf inQuotes = False AndAlso c = ","c Then
                 sb.Append(System.Convert.ToChar(9))
             Else
                 sb.Append(c)
