@@ -246,10 +246,10 @@ Module SortLib
         If (Start < 0) Then Exit Sub
         If (Count < 2) Then Exit Sub
         Dim s As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer
+        Dim l As Integer, u As Integer
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For s = 1 To 32
@@ -262,14 +262,14 @@ Module SortLib
             End If
         Next s
 
-        For s = s2 To s3
+        For s = l To u
             Indx(s) = s
         Next s
 
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For s = s2 + h To s3
+            For s = l + h To u
                 j = Indx(s)
                 hd = s
                 ' The strict > leaves equal keys where they are in this pass.
@@ -277,7 +277,7 @@ Module SortLib
                     Indx(hd) = Indx(hd - h)
                     hd = hd - h
                     ' Checked before the next comparison so the walk never reads below Start.
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -294,11 +294,11 @@ Module SortLib
     Public Sub SortInt(ByRef Data() As Integer, ByVal Start As Integer, ByVal Count As Integer)
         If (Start < 0) Then Exit Sub
         If (Count < 2) Then Exit Sub
-        Dim s As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer, d As Integer
+        Dim s As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
+        Dim l As Integer, u As Integer, d As Integer
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For s = 1 To 32
@@ -312,7 +312,7 @@ Module SortLib
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For s = s2 + h To s3
+            For s = l + h To u
                 ' d holds the value being inserted while larger values h apart move up over its
                 ' slot.
                 d = Data(s)
@@ -320,7 +320,7 @@ Module SortLib
                 Do While (Data(hd - h) > d)
                     Data(hd) = Data(hd - h)
                     hd = hd - h
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -336,11 +336,11 @@ Module SortLib
     Public Sub SortInt2(ByRef Data() As Integer, ByVal Start As Integer, ByVal Count As Integer)
         If (Start < 0) Then Exit Sub
         If (Count < 2) Then Exit Sub
-        Dim s As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer, d As Integer
+        Dim s As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
+        Dim l As Integer, u As Integer, d As Integer
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For s = 1 To 32
@@ -354,13 +354,13 @@ Module SortLib
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For s = s2 + h To s3
+            For s = l + h To u
                 d = Data(s)
                 hd = s
                 Do While (Data(hd - h) < d)
                     Data(hd) = Data(hd - h)
                     hd = hd - h
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -377,10 +377,10 @@ Module SortLib
         If (Count < 2) Then Exit Sub
 
         Dim i As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer
+        Dim l As Integer, u As Integer
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For i = 1 To 32
@@ -392,19 +392,19 @@ Module SortLib
             End If
         Next i
 
-        For i = s2 To s3
+        For i = l To u
             Indx(i) = i
         Next i
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For i = s2 + h To s3
+            For i = l + h To u
                 j = Indx(i)
                 hd = i
                 Do While (Data(Indx(hd - h)) > Data(j))
                     Indx(hd) = Indx(hd - h)
                     hd = hd - h
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -422,11 +422,11 @@ Module SortLib
         If (Start < 0) Then Exit Sub
         If (Count < 2) Then Exit Sub
 
-        Dim s As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer, d As Double
+        Dim s As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
+        Dim l As Integer, u As Integer, d As Double
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For s = 1 To 32
@@ -440,13 +440,13 @@ Module SortLib
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For s = s2 + h To s3
+            For s = l + h To u
                 d = Data(s)
                 hd = s
                 Do While (Data(hd - h) > d)
                     Data(hd) = Data(hd - h)
                     hd = hd - h
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -462,11 +462,11 @@ Module SortLib
         If (Start < 0) Then Exit Sub
         If (Count < 2) Then Exit Sub
 
-        Dim s As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer, d As Double
+        Dim s As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
+        Dim l As Integer, u As Integer, d As Double
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For s = 1 To 32
@@ -480,13 +480,13 @@ Module SortLib
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For s = s2 + h To s3
+            For s = l + h To u
                 d = Data(s)
                 hd = s
                 Do While (Data(hd - h) < d)
                     Data(hd) = Data(hd - h)
                     hd = hd - h
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -504,10 +504,10 @@ Module SortLib
         If (Count < 2) Then Exit Sub
 
         Dim i As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer
+        Dim l As Integer, u As Integer
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For i = 1 To 32
@@ -519,19 +519,19 @@ Module SortLib
             End If
         Next i
 
-        For i = s2 To s3
+        For i = l To u
             Indx(i) = i
         Next i
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For i = s2 + h To s3
+            For i = l + h To u
                 j = Indx(i)
                 hd = i
                 Do While (Data(Indx(hd - h)) > Data(j))
                     Indx(hd) = Indx(hd - h)
                     hd = hd - h
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -550,10 +550,10 @@ Module SortLib
         If (Count < 2) Then Exit Sub
 
         Dim i As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer
+        Dim l As Integer, u As Integer
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For i = 1 To 32
@@ -565,19 +565,19 @@ Module SortLib
             End If
         Next i
 
-        For i = s2 To s3
+        For i = l To u
             Indx(i) = i
         Next i
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For i = s2 + h To s3
+            For i = l + h To u
                 j = Indx(i)
                 hd = i
                 Do While (Data(Indx(hd - h)) < Data(j))
                     Indx(hd) = Indx(hd - h)
                     hd = hd - h
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -596,11 +596,11 @@ Module SortLib
         If (Start < 0) Then Exit Sub
         If (Count < 2) Then Exit Sub
 
-        Dim s As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer, d As String
+        Dim s As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
+        Dim l As Integer, u As Integer, d As String
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For s = 1 To 32
@@ -614,13 +614,13 @@ Module SortLib
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For s = s2 + h To s3
+            For s = l + h To u
                 d = Data(s)
                 hd = s
                 Do While (Data(hd - h) > d)
                     Data(hd) = Data(hd - h)
                     hd = hd - h
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -639,11 +639,11 @@ Module SortLib
         If (Count < 2) Then Exit Sub
 
         Dim i As Integer, j As Integer, s1 As Integer, h As Integer, hd As Integer, m As Integer
-        Dim s2 As Integer, s3 As Integer
+        Dim l As Integer, u As Integer
 
         Dim gaps(32) As Integer
-        s2 = Start
-        s3 = Start + Count - 1
+        l = Start
+        u = Start + Count - 1
         m = 32
         h = 1
         For i = 1 To 32
@@ -654,19 +654,19 @@ Module SortLib
                 Exit For
             End If
         Next i
-        For i = s2 To s3
+        For i = l To u
             Indx(i) = i
         Next i
         For s1 = m To 1 Step -1
             h = gaps(s1)
             'insertion sort
-            For i = s2 + h To s3
+            For i = l + h To u
                 j = Indx(i)
                 hd = i
                 Do While (Data(Indx(hd - h)) > Data(j))
                     Indx(hd) = Indx(hd - h)
                     hd = hd - h
-                    If (hd - h < s2) Then
+                    If (hd - h < l) Then
                         Exit Do
                     End If
                 Loop
@@ -689,11 +689,11 @@ Module SortLib
         Dim i As Integer
         Dim u As Integer, l As Integer, x As Integer, j As Integer
         Dim d As Integer
-        ' us holds the lower and ls the upper bound of each deferred range. The larger side of
+        ' lstack and ustack hold the bounds of each deferred range. The larger side of
         ' every split is pushed and the smaller one is worked on next, so each push at least
         ' halves the live range; for any Integer count that is at most 31 pushes above the base
         ' entry, which fits the 32 slots.
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
@@ -701,8 +701,8 @@ Module SortLib
         s = 1
         ' Slot 1 holds the whole range as a base entry; popping it drops s to 0 and ends the sort
         ' without sorting that range again.
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
@@ -748,20 +748,20 @@ Module SortLib
                 ' An empty side, where i = l or i = u, gives u <= l on the next round, which pops
                 ' a deferred range.
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
                 ' The current range has nothing left to split; resume the most recently deferred
                 ' one.
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -785,8 +785,8 @@ Module SortLib
 
         Dim i As Integer
         Dim u As Integer, l As Integer, x As Integer, j As Integer
-        Dim d As Integer, x1 As Integer
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim d As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
@@ -798,15 +798,14 @@ Module SortLib
 
 
         s = 1
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
                 ' The pivot key is read once through the index because Indx(u) may move for a
                 ' moment during the swaps.
-                x1 = Indx(u)
-                d = Data(x1)
+                d = Data(Indx(u))
                 i = l - 1
                 j = u
                 While (True)
@@ -833,18 +832,18 @@ Module SortLib
 
                 s = s + 1
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -863,14 +862,14 @@ Module SortLib
         Dim i As Integer
         Dim u As Integer, l As Integer, j As Integer
         Dim d As Long, x As Long
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
         u = Start + Count - 1
         s = 1
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
@@ -902,18 +901,18 @@ Module SortLib
 
                 s = s + 1
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -933,8 +932,8 @@ Module SortLib
 
         Dim i As Integer
         Dim u As Integer, l As Integer, j As Integer
-        Dim d As Long, x As Integer, x1 As Integer
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim d As Long, x As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
@@ -944,13 +943,12 @@ Module SortLib
         Next i
 
         s = 1
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
-                x1 = Indx(u)
-                d = Data(x1)
+                d = Data(Indx(u))
                 i = l - 1
                 j = u
                 While (True)
@@ -977,18 +975,18 @@ Module SortLib
 
                 s = s + 1
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -1007,14 +1005,14 @@ Module SortLib
         Dim i As Integer
         Dim u As Integer, l As Integer, j As Integer
         Dim d As Double, x As Double
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
         u = Start + Count - 1
         s = 1
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
@@ -1046,18 +1044,18 @@ Module SortLib
 
                 s = s + 1
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -1076,14 +1074,14 @@ Module SortLib
         Dim i As Integer
         Dim u As Integer, l As Integer, j As Integer
         Dim d As Double, x As Double
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
         u = Start + Count - 1
         s = 1
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
@@ -1115,18 +1113,18 @@ Module SortLib
 
                 s = s + 1
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -1144,8 +1142,8 @@ Module SortLib
 
         Dim i As Integer
         Dim u As Integer, l As Integer, j As Integer
-        Dim d As Double, x As Integer, x1 As Integer
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim d As Double, x As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
@@ -1155,13 +1153,12 @@ Module SortLib
         Next i
 
         s = 1
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
-                x1 = Indx(u)
-                d = Data(x1)
+                d = Data(Indx(u))
                 i = l - 1
                 j = u
                 While (True)
@@ -1188,18 +1185,18 @@ Module SortLib
 
                 s = s + 1
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -1220,8 +1217,8 @@ Module SortLib
 
         Dim i As Integer
         Dim u As Integer, l As Integer, j As Integer
-        Dim d As Double, x As Integer, x1 As Integer
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim d As Double, x As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
@@ -1231,13 +1228,12 @@ Module SortLib
         Next i
 
         s = 1
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
-                x1 = Indx(u)
-                d = Data(x1)
+                d = Data(Indx(u))
                 i = l - 1
                 j = u
                 While (True)
@@ -1265,18 +1261,18 @@ Module SortLib
 
                 s = s + 1
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -1295,14 +1291,14 @@ Module SortLib
         Dim i As Integer
         Dim u As Integer, l As Integer, j As Integer
         Dim d As String, x As String
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
         u = Start + Count - 1
         s = 1
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
@@ -1334,18 +1330,18 @@ Module SortLib
 
                 s = s + 1
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -1365,9 +1361,9 @@ Module SortLib
         If (Count < 2) Then Exit Sub
 
         Dim i As Integer
-        Dim u As Integer, l As Integer, j As Integer, x1 As Integer, x As Integer
+        Dim u As Integer, l As Integer, j As Integer, x As Integer
         Dim d As String
-        Dim us(32) As Integer, ls(32) As Integer
+        Dim lstack(32) As Integer, ustack(32) As Integer
         Dim s As Integer
 
         l = Start
@@ -1379,13 +1375,12 @@ Module SortLib
 
 
         s = 1
-        us(s) = l
-        ls(s) = u
+        lstack(s) = l
+        ustack(s) = u
         While (True)
             If (u > l) Then
 
-                x1 = Indx(u)
-                d = Data(x1)
+                d = Data(Indx(u))
                 i = l - 1
                 j = u
                 While (True)
@@ -1412,18 +1407,18 @@ Module SortLib
 
                 s = s + 1
                 If (i - l > u - i) Then
-                    us(s) = l
-                    ls(s) = i - 1
+                    lstack(s) = l
+                    ustack(s) = i - 1
                     l = i + 1
                 Else
-                    us(s) = i + 1
-                    ls(s) = u
+                    lstack(s) = i + 1
+                    ustack(s) = u
                     u = i - 1
                 End If
 
             Else
-                l = us(s)
-                u = ls(s)
+                l = lstack(s)
+                u = ustack(s)
                 s = s - 1
                 If (s = 0) Then Exit While
             End If
@@ -1501,7 +1496,6 @@ Module SortLib
     ''' Count must be at least 1; with Count = 1 the result is 1 or -1.
     ''' </summary>
     Public Function QFindDbl(ByVal Data() As Double, ByVal Count As Integer, ByVal DblV As Double, ByVal eps As Double) As Integer
-        Dim i As Integer
         Dim l As Integer, u As Integer, m As Integer
 
         l = 1 : u = Count
