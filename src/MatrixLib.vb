@@ -98,7 +98,7 @@ Module MatrixLib
         'eigenvalues whenever possible.
         Dim iexc As Integer, j As Integer, m As Integer
         Dim rowiso As Boolean, coliso As Boolean
-        Dim sfmin2 As Double, c As Double, f As Double, ira As Double, ica As Double
+        Dim radixsq As Double, c As Double, f As Double, g As Double, finv As Double
         Dim i As Integer, jj As Integer, k As Integer, l As Integer
         Dim r As Double
         Dim radix As Double
@@ -107,12 +107,12 @@ Module MatrixLib
         'the base of the machine floating point representation.
         radix = 16.0
         '
-        sfmin2 = radix * radix
+        radixsq = radix * radix
         ' Rows and columns in k..l form the part not yet isolated. Those moved below l or left of
         ' k hold eigenvalues already isolated.
         k = 1
         l = n
-        Dim saa As Double
+        Dim s As Double
         ' started makes the first pass skip the exchange block. Later passes enter the loop to
         ' perform the exchange found on the previous pass.
         Dim started As Boolean = False
@@ -225,39 +225,39 @@ LABEL130:
                     'find the number f such that the real number
                     'scale(j) * f is within a factor radix of
                     'the ratio c/r
-                    ira = r / radix
+                    g = r / radix
                     f = 1.0
-                    saa = c + r
+                    s = c + r
 LABEL175:
                     ' f is a power of radix. Scaling by it changes only the binary exponent, so
                     ' balancing adds no rounding error.
-                    If (c < ira) Then
+                    If (c < g) Then
                         f = f * radix
                         ' c is scaled by radix squared because the column grows by f while the row
                         ' shrinks by f. Example: c=1 and r=1000 give f=16, after which c stands
                         ' for 256.
-                        c = c * sfmin2 '16**2
+                        c = c * radixsq '16**2
                         GoTo LABEL175
                     End If
-                    ira = r * radix
+                    g = r * radix
 LABEL185:
-                    If (c >= ira) Then
+                    If (c >= g) Then
                         f = f / radix
-                        c = c / sfmin2 '/16**2
+                        c = c / radixsq '/16**2
                         GoTo LABEL185
                     End If
                     '
                     'now scale matrix if and only if the overall
                     '   norm is decreased by the scaling
                     '
-                    If ((c + r) / f < 0.95 * saa) Then
-                        ica = 1.0 / (f)
+                    If ((c + r) / f < 0.95 * s) Then
+                        finv = 1.0 / (f)
                         scale(j) = scale(j) * (f)
                         noconv = True
                         ' The row is scaled from column k and the column up to row l. The entries
                         ' skipped there lie in the isolated part and are zero.
                         For i = k To n
-                            a(j, i) = a(j, i) * ica
+                            a(j, i) = a(j, i) * finv
                         Next i
                         For i = 1 To l
                             a(i, j) = a(i, j) * f
@@ -397,7 +397,7 @@ LABEL185:
         'this subroutine accumulates the stabilized elementary
         'similarity transformations used in the reduction of a
         'real general matrix to upper hessenberg form by  elmhes.
-        Dim i As Integer, j As Integer, kl As Integer, mp As Integer, mm As Integer, mp1 As Integer
+        Dim i As Integer, j As Integer, kl As Integer, mm As Integer, mp As Integer, mp1 As Integer
         'initialize z to the identity matrix.
         For j = 1 To n
             For i = 1 To n
@@ -411,24 +411,24 @@ LABEL185:
             Exit Sub
         End If
         'for mp=igh-1 step -1 until low+1 do begin
-        For mp = 1 To kl
-            ' mm runs from igh-1 down to low+1, so the transformations are applied in reverse
+        For mm = 1 To kl
+            ' mp runs from igh-1 down to low+1, so the transformations are applied in reverse
             ' order of elmhes.
-            mm = igh - mp
-            mp1 = mm + 1
+            mp = igh - mm
+            mp1 = mp + 1
             For i = mp1 To igh
-                ' These are the multipliers elmhes left below the subdiagonal in column mm-1.
-                z(i, mm) = a(i, mm - 1)
+                ' These are the multipliers elmhes left below the subdiagonal in column mp-1.
+                z(i, mp) = a(i, mp - 1)
             Next i
-            i = int(mm)
-            If (i <> mm) Then
-                For j = mm To igh
-                    z(mm, j) = z(i, j)
+            i = int(mp)
+            If (i <> mp) Then
+                For j = mp To igh
+                    z(mp, j) = z(i, j)
                     z(i, j) = 0.0
                 Next j
-                z(i, mm) = 1.0
+                z(i, mp) = 1.0
             End If
-        Next mp
+        Next mm
     End Sub
     Sub hqr2(ByVal n As Integer, ByVal low As Integer, ByVal igh As Integer, _
              ByRef h(,) As Double, ByRef wr() As Double, ByRef wi() As Double, _
@@ -452,10 +452,9 @@ LABEL185:
         Dim notlas As Boolean
         Dim p As Double, q As Double, r As Double, ra As Double
         Dim s As Double, sa As Double
-        Dim oneroot As Boolean, please As Boolean
+        Dim oneroot As Boolean, reflect As Boolean
         Dim t As Double, tst1 As Double, tst2 As Double, vi As Double, vr As Double
         Dim w As Double, x As Double, y As Double, zz As Double
-        Dim zzr As Double
         '
         '.......... store roots isolated by balanc
         '           and compute matrix norm ..........
@@ -583,7 +582,7 @@ LABEL185:
                 '......double qr step involving rows l to en and
                 '      columns m to en.....
                 For k = m To na
-                    please = True
+                    reflect = True
                     ' The last step (k=na) has only two rows left, so it uses a 2-element
                     ' reflector instead of a 3-element one.
                     notlas = (k <> na)
@@ -597,7 +596,7 @@ LABEL185:
                         x = Math.Abs(p) + Math.Abs(q) + Math.Abs(r)
                         ' A zero column segment needs no reflector, so this step is skipped.
                         If (x = 0.0) Then
-                            please = False
+                            reflect = False
                         Else
                             p = p / x
                             q = q / x
@@ -605,7 +604,7 @@ LABEL185:
                         End If
                     End If
                     '
-                    If (please) Then
+                    If (reflect) Then
                         ' s takes the sign of p so that p+s below does not cancel.
                         If (p >= 0.0) Then
                             s = Math.Abs(Math.Sqrt(p * p + q * q + r * r))
@@ -760,8 +759,7 @@ LABEL185:
             p = wr(en)
             q = wi(en)
             na = en - 1
-            zzr = q
-            If (zzr = 0.0) Then
+            If (q = 0.0) Then
                 '.....real vector.....
                 m = en
                 h(en, en) = 1.0
@@ -823,7 +821,7 @@ LABEL185:
                         End If
                     Next ii
                 End If
-            ElseIf (zzr < 0.0) Then
+            ElseIf (q < 0.0) Then
                 '.....complex vector.....
                 m = na
                 '.....last vector component chosen imaginary so that
@@ -1858,7 +1856,7 @@ LABEL185:
                 ByVal alpha As Double, ByVal a(,) As Double, ByVal b(,) As Double, _
                 ByVal beta As Double, ByRef c(,) As Double)
 
-        Dim nota, notb As Boolean, nrowa, nrowb, ncola, lda, lenb, ldc, i, j, l As Integer
+        Dim nota, notb As Boolean, nrowa, nrowb, ncola, lda, ldb, ldc, i, j, l As Integer
         Dim temp As Double, info As Integer
         Dim one As Double = 1.0, zero As Double = 0.0
 
@@ -1870,7 +1868,7 @@ LABEL185:
         ' The leading dimensions come from UBound, so the arrays must be declared with at least
         ' the required number of rows.
         lda = UBound(a, 1)
-        lenb = UBound(b, 1)
+        ldb = UBound(b, 1)
         ldc = UBound(c, 1)
         If (nota) Then
             nrowa = m
@@ -1900,7 +1898,7 @@ LABEL185:
             info = 5
         ElseIf (lda < (Math.Max(1, nrowa))) Then
             info = 8
-        ElseIf (lenb < (Math.Max(1, nrowb))) Then
+        ElseIf (ldb < (Math.Max(1, nrowb))) Then
             info = 10
         ElseIf (ldc < (Math.Max(1, m))) Then
             info = 13
@@ -2456,7 +2454,7 @@ LABEL185:
         End If
         Dim c, h, i, j, k, l, m1, m11, its, icnt As Integer
         Dim f, fg, s, x, y, z, z1, zzz, xl, yk, zk, hh As Double
-        Dim g As Boolean
+        Dim noconv As Boolean
         Dim e1() As Double ' dim(e1,n)
         ReDim e1(n)
 
@@ -2465,7 +2463,6 @@ LABEL185:
         ier = 0
         For l = 1 To n
             m11 = l + 1
-            zzz = 0
             z = 0
             For i = l To m
                 z = z + (a(i, l) ^ 2.0)
@@ -2596,7 +2593,7 @@ LABEL185:
             x = System.Math.Max(x, Math.Abs(d(k)) + Math.Abs(e1(k)))
         Next k
         For k = n To 1 Step (-1)
-            g = True
+            noconv = True
             its = 1
             Do
                 ' A negligible d(k) is handled by rotations that remove the superdiagonal coupling
@@ -2660,7 +2657,7 @@ LABEL185:
                             Next j
                         End If
                     End If
-                    g = False
+                    noconv = False
                     Exit Do
                 End If
                 'shift from bottom 2*2 minor
@@ -2709,7 +2706,7 @@ LABEL185:
                 d(k) = xl
                 its = its + 1
             Loop While (its <= 30)
-            If (g) Then
+            If (noconv) Then
                 ier = k 'linear algebraic svd fails.
                 Exit Sub
             End If
