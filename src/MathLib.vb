@@ -270,7 +270,7 @@ Module MathLib
                   ByRef c() As Double, ByRef p(,) As Integer, ByRef np As Integer)
 
       Dim co As Double
-      Dim d, i, j, k, v As Integer
+      Dim d, i, k, v As Integer
 
       np = 0 : If (n < 1 OrElse l < 1) Then Exit Sub 'Get out on incorrect input
       ' With l = 1 the first pass would reach the ElseIf with v and k never set. For l of 2 or
@@ -428,7 +428,7 @@ Module MathLib
    Sub PartIntR2(ByVal n As Integer, ByVal l As Integer,
                 ByRef p(,) As Integer, ByRef np As Integer)
 
-      Dim d, i, j, k, v As Integer
+      Dim d, i, k, v As Integer
 
       np = 0 : If (n < 1 OrElse l < 1) Then Exit Sub 'Get out on incorrect input
       ' Same reason as in PartIntRC2: l = 1 would reach the ElseIf with v unset.
@@ -638,11 +638,10 @@ Module MathLib
    Sub GenPermGS(ByVal d() As Integer, ByVal n As Integer,
                  ByRef p(,) As Integer, ByRef np As Integer)
 
-      Dim e As Double 'For number of partitions
+      Dim e As Double 'For number of permutations
       Dim h As Integer
       Dim l, m As Integer
-      Dim t As Integer
-      Dim i, j, k, n1 As Integer 'Integer loop indexes
+      Dim j, k As Integer 'Integer loop indexes
       Dim a(), l1(), k1(), idx() As Integer 'Internal vectors
 
       np = 0 : If (n < 1) Then Exit Sub
@@ -782,9 +781,9 @@ Module MathLib
 
       Dim a(), b() As Integer
       Dim i, j, m, n1 As Integer
-      Dim even As Boolean
+      Dim swapped As Boolean
       Dim t As Integer
-      Dim k, k1, r, s, u As Integer
+      Dim k, r As Integer
 
       np = 0 : If (n < 1) Then Exit Sub
       ' 13! does not fit in Integer, so n is limited to 12.
@@ -802,8 +801,8 @@ Module MathLib
          ' Each pass finds the single adjacent swap that leads to the next permutation. b is a
          ' working copy from which larger elements are removed in turn.
          For i = 1 To n : b(i) = a(i) : Next i
-         even = False : n1 = n
-         While ((n1 > 1) And (Not even))
+         swapped = False : n1 = n
+         While ((n1 > 1) And (Not swapped))
             i = 1 : While (b(i) <> n1) : i += 1 : End While
             For j = i To n1 - 1
                b(j) = b(j + 1)
@@ -819,7 +818,7 @@ Module MathLib
                   n1 -= 1
                Else
                   r = a(t + i) : a(t + i) = a(t + i + 1) : a(t + i + 1) = r
-                  even = True
+                  swapped = True
                End If
             Else
                If (i = 1) Then
@@ -829,7 +828,7 @@ Module MathLib
                   n1 -= 1 : t += 1
                Else
                   r = a(t + i) : a(t + i) = a(t + i - 1) : a(t + i - 1) = r
-                  even = True
+                  swapped = True
                End If
             End If
          End While
@@ -986,7 +985,7 @@ Module MathLib
       Dim e(), g() As Integer
       Dim l() As Integer
       Dim h() As Boolean
-      Dim t, p As Double
+      Dim t As Double
       Dim i, j, k As Integer
 
       np = 0 : If (n < 1 OrElse m < 1) Then Exit Sub
@@ -1225,7 +1224,7 @@ Module MathLib
    Function nCombRM(ByVal n As Integer, ByVal m As Integer, ByVal mx() As Integer) As Integer
 
       Dim a(), b(), s() As Integer 'Internal vectors
-      Dim i, j, k, l, mn As Integer 'Local indexes
+      Dim i, j, k, mn As Integer 'Local indexes
 
       If (n < 1) Then Return 0
       ' With m = 0 the empty selection is the one combination.
@@ -1378,21 +1377,21 @@ Module MathLib
       'Check for input errors
       If (n1 < 1 OrElse n2 < 1) Then Return 0
 
-      Dim n4, n5, n6 As Integer
+      Dim a, b, r As Integer
 
       'Initialize numbers
       If (n1 >= n2) Then
-         n6 = Abs(n1) : n5 = Abs(n2)
+         a = Abs(n1) : b = Abs(n2)
       Else
-         n6 = Abs(n2) : n5 = Abs(n1)
+         a = Abs(n2) : b = Abs(n1)
       End If
 
       'Algorithm loop
       Do
-         ' n5 is at least 1 and the loop returns as soon as a remainder is 0, so Mod never divides
+         ' b is at least 1 and the loop returns as soon as a remainder is 0, so Mod never divides
          ' by zero. Example 18 and 12: 6, then 0, returns 6.
-         n4 = n6 Mod n5 : If (n4 = 0) Then Return n5
-         n6 = n5 : n5 = n4
+         r = a Mod b : If (r = 0) Then Return b
+         a = b : b = r
       Loop
 
    End Function
@@ -1421,7 +1420,7 @@ Module MathLib
    ''' <param name="ArgD">ParametersArray</param>
    Function MinI(ByVal ParamArray ArgD() As Object) As Integer
 
-      Dim d As Object : Dim i, k, m As Integer
+      Dim d As Object : Dim k, m As Integer
       ' With no arguments the result is Int32.MaxValue. CInt rounds fractions to even.
       k = Int32.MaxValue
       For Each d In ArgD
@@ -1438,7 +1437,7 @@ Module MathLib
    ''' <param name="ArgD">ParametersArray</param>
    Function MaxI(ByVal ParamArray ArgD() As Object) As Integer
 
-      Dim d As Object : Dim i, k, m As Integer
+      Dim d As Object : Dim k, m As Integer
       k = Int32.MinValue
       For Each d In ArgD
          m = CInt(d) : If (m > k) Then k = m
