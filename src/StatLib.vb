@@ -56,7 +56,7 @@ Module StatLib
         Dim t As Double
         Dim i, j, k As Integer
         Dim sn(), smi() As Integer
-        Dim xm(), sxmi(), sxmj(), sxmmi() As Double
+        Dim xm(), sxmi(), sxmmi() As Double
 
         'Initialization
         imax = 0                'Group Number
@@ -69,14 +69,11 @@ Module StatLib
         End If
 
         ReDim sxmi(m)
-        ReDim sxmj(m)
         For i = 1 To m
             sxmi(i) = 0.0
-            sxmj(i) = 0.0
             For j = 1 To mx(i)
                 sxmi(i) = sxmi(i) + dt(i, j)
             Next j
-            sxmj(i) = sxmi(i) / mx(i)
         Next i
         ReDim sn(m)
         ReDim smi(m)
@@ -149,7 +146,7 @@ Module StatLib
         '   p         : probability
         '   g         : judge
 
-        Dim t, ss, sq, sig As Double
+        Dim t, ss, sq, cval As Double
         Dim nm, i, j As Integer
         Dim sn(), sm() As Integer
         Dim xm(), sxm(), sxmi(), sxmj() As Double
@@ -220,12 +217,12 @@ Module StatLib
         Next i
 
         'Single Ascending SLB
-        Call maxtpnt(0.05, m, mx, 1.0E-05, sig)
-        ' sig is the 5% critical value for these group sizes; computing it rewrites the shared mt*
+        Call maxtpnt(0.05, m, mx, 1.0E-05, cval)
+        ' cval is the 5% critical value for these group sizes; computing it rewrites the shared mt*
         ' variables, which maxtq overwrites again below.
         For i = 1 To m - 1
-            ' Each bound is the observed difference minus sig times its standard error.
-            slb(i) = CDbl(sxm(i) - xm(i)) - Sqrt((1.0 / sn(i) + 1.0 / sm(i)) * sq) * sig
+            ' Each bound is the observed difference minus cval times its standard error.
+            slb(i) = (sxm(i) - xm(i)) - Sqrt((1.0 / sn(i) + 1.0 / sm(i)) * sq) * cval
         Next i
 
         'Step Up
@@ -236,7 +233,7 @@ Module StatLib
         ' slb(m) is the sum of i*(m-i)*slb(i) divided by m*m*(m+1)/12; for m = 3 the weights are 2
         ' and 2 and the divisor is 3. The product m*m*(m+1) is Integer arithmetic and overflows
         ' for m above 1289.
-        slb(m) = ss / CDbl(m * m * (m + 1) / 12.0)
+        slb(m) = ss / (m * m * (m + 1) / 12.0)
 
         Call maxtq(tmax, m, mx, 1.0E-05, p)
         Call judgeq(p, g)
@@ -568,8 +565,8 @@ Module StatLib
 
     ''' <summary>
     ''' Power of the maximum t-test with sigma estimated on sum(mx) - n degrees of freedom; the
-    ''' result comes from integrating t.maxtpwr_func over [lim1, lim2]. Requires sum(mx) &gt; n so
-    ''' that Log(nv) and Sqrt(nv) are defined.
+    ''' result comes from integrating maxtpwr_func over [lim1, lim2]. Requires sum(mx) &gt; n so that
+    ''' Log(nv) and Sqrt(nv) are defined.
     ''' </summary>
     Public Sub maxtpwr(ByVal alpha As Double, ByVal n As Integer, ByVal mx() As Integer, _
                        ByVal sm() As Double, ByVal sigma As Double, ByVal eps As Double, _
@@ -588,8 +585,8 @@ Module StatLib
 
         Dim i, j As Integer
         Dim lim1, lim2 As Double
-        Dim t As maxtFunc
-        Dim sn1, sn2, xn1, xn2, cval, nv, avv, bbv As Double
+        Dim integrand As maxtFunc
+        Dim sn1, sn2, xn1, xn2, cval, nv, avv As Double
         Dim a(), b() As Double
         Dim f1 As Double
 
@@ -621,8 +618,7 @@ Module StatLib
         avv = 0.5 * nv
         ' mte is the log normalizing constant of the density of s/sigma on nv degrees of freedom,
         ' which maxtXd evaluates.
-        bbv = avv * Log(nv) - lgamm(avv) - (avv - 1.0) * Log(2.0)
-        mte = bbv
+        mte = avv * Log(nv) - lgamm(avv) - (avv - 1.0) * Log(2.0)
 
         'Number data Caluculation
         ReDim mtr(n - 1)
@@ -683,8 +679,8 @@ Module StatLib
             lim1 = 0.00000001
         End If
         lim2 = 1.0 + 10 / Sqrt(nv)
-        t = New maxtFunc
-        Call lauint(AddressOf t.maxtpwr_func, lim1, lim2, eps, f1)
+        integrand = New maxtFunc
+        Call lauint(AddressOf integrand.maxtpwr_func, lim1, lim2, eps, f1)
         'Power Value
         If f1 > 1.0 Then
             pwr = 0.0
@@ -771,8 +767,8 @@ Module StatLib
         Dim i, j As Integer
         Dim d As Double
         Dim a2, b2 As Double
-        Dim nv, avv, bbv As Double
-        Dim maxs As maxtFunc
+        Dim nv, avv As Double
+        Dim integrand As maxtFunc
         Dim sn1, sn2, f1 As Double
 
         'Initialization
@@ -797,8 +793,7 @@ Module StatLib
 
         'Coefficient Caluculation D, E
         avv = 0.5 * nv
-        bbv = avv * Log(nv) - lgamm(avv) - (avv - 1.0) * Log(2.0)
-        mte = bbv
+        mte = avv * Log(nv) - lgamm(avv) - (avv - 1.0) * Log(2.0)
 
         'Number data Caluculation
         ReDim mtr(n - 1)
@@ -827,8 +822,8 @@ Module StatLib
             a2 = 0.00000001
         End If
         b2 = 1 + d
-        maxs = New maxtFunc
-        Call lauint(AddressOf maxs.maxtq_func, a2, b2, eps, f1)
+        integrand = New maxtFunc
+        Call lauint(AddressOf integrand.maxtq_func, a2, b2, eps, f1)
 
         'Probabilty Point
         If f1 > 1.0 Then
@@ -864,7 +859,7 @@ Module StatLib
         Dim i, j, k, mi, nm As Integer
         Dim fk(), gk() As Double
 
-        mi = 257
+        mi = nlau
         nm = mi - 1
         wx = 0.398942280401433
         ' The lower limit -20 truncates the normal tail; the mass below it is negligible beside 1
@@ -929,7 +924,7 @@ Module StatLib
         Dim i, j, k, mi, nm As Integer
         Dim fk(), gk() As Double
 
-        mi = 257
+        mi = nlau
         nm = mi - 1
         wx = 0.398942280401433
         zlim = -20.0
@@ -1327,7 +1322,7 @@ Module StatLib
         Dim i, j, k, l, m, mn, np, np1, n2m, mcm, mcf, lv As Integer
         Dim ic, jc, inew, iold As Integer
         Dim dsw, dm2s, h0, h2, s1, s2 As Double
-        Dim sfact(), sfact1(), sfact2() As Double
+        Dim sfact(), hsum1(), hsum2() As Double
         Dim nx(), swx(), sx1(), sx2() As Double
         Dim sx(,), wx(,) As Double
         Dim ime1(,), jme1(,) As Integer
@@ -1474,20 +1469,19 @@ Module StatLib
         Next i
         ReDim ime1(np, k)
         ReDim jme1(np1, m)
-        ReDim sfact1(np)
-        ReDim sfact2(np1)
+        ReDim hsum1(np)
+        ReDim hsum2(np1)
         ReDim sx(np, mcm)
         ReDim wx(np1, mcf)
-        ' sfact1 and sfact2 receive, per combination, the sum over groups of (rank sum)^2 / size;
-        ' they are not factorials. sx and wx keep each group's rank sum so later exchanges can be
-        ' applied incrementally.
-        Call GenCombStruct(jjme1, cfk1, iime1, sx1, np, k, mcm, mn, ime1, sfact1, sx)
-        Call GenCombStruct(jjme11, cfk2, iime11, sx2, np1, m, mcf, mn, jme1, sfact2, wx)
+        ' hsum1 and hsum2 receive, per combination, the sum over groups of (rank sum)^2 / size;
+        ' sx and wx keep each group's rank sum so later exchanges can be applied incrementally.
+        Call GenCombStruct(jjme1, cfk1, iime1, sx1, np, k, mcm, mn, ime1, hsum1, sx)
+        Call GenCombStruct(jjme11, cfk2, iime11, sx2, np1, m, mcf, mn, jme1, hsum2, wx)
 
-        ' Subtracting dsw once here lets the test below compare sfact1 + sfact2 with 0 (within
+        ' Subtracting dsw once here lets the test below compare hsum1 + hsum2 with 0 (within
         ' eps) instead of with dsw.
         For i = 1 To np1
-            sfact2(i) = sfact2(i) - dsw
+            hsum2(i) = hsum2(i) - dsw
         Next i
 
         'Exchange of Items between the Two Sets
@@ -1532,26 +1526,26 @@ Module StatLib
             ' nx2(np1) as the smallest, so the indices must come back in descending order of
             ' value. If even the two largest miss, nothing counts; if the two smallest reach, all
             ' np * np1 pairs count.
-            Call QSortDblIX2(sfact1, nx1, 1, np)
-            Call QSortDblIX2(sfact2, nx2, 1, np1)
+            Call QSortDblIX2(hsum1, nx1, 1, np)
+            Call QSortDblIX2(hsum2, nx2, 1, np1)
 
-            If sfact1(nx1(1)) + sfact2(nx2(1)) >= (-eps) Then
+            If hsum1(nx1(1)) + hsum2(nx2(1)) >= (-eps) Then
 
-                If sfact1(nx1(np)) + sfact2(nx2(np1)) >= (-eps) Then
+                If hsum1(nx1(np)) + hsum2(nx2(np1)) >= (-eps) Then
 
                     h2 = h2 + np * np1
                 Else
 
                     For i = 1 To np
 
-                        If sfact1(nx1(i)) + sfact2(nx2(np1)) >= (-eps) Then
+                        If hsum1(nx1(i)) + hsum2(nx2(np1)) >= (-eps) Then
 
                             h2 = h2 + np1
                         Else
 
                             For j = 1 To np1
 
-                                If sfact1(nx1(i)) + sfact2(nx2(j)) >= (-eps) Then
+                                If hsum1(nx1(i)) + hsum2(nx2(j)) >= (-eps) Then
 
                                     h2 = h2 + 1
                                 ElseIf j <> 1 Then
@@ -1663,16 +1657,16 @@ Module StatLib
 
                 j = ime1(i, ic)
                 ' Adding s1 to a group with rank sum S and size n changes S^2/n by s1*(s1 + 2S)/n;
-                ' e.g. S = 5, n = 2, s1 = 1 gives (36 - 25)/2 = 5.5. sfact1 must be updated before
+                ' e.g. S = 5, n = 2, s1 = 1 gives (36 - 25)/2 = 5.5. hsum1 must be updated before
                 ' sx, because the formula needs the old S.
-                sfact1(i) = sfact1(i) + s1 * (s1 + 2.0 * sx(i, j)) / iime1(j)
+                hsum1(i) = hsum1(i) + s1 * (s1 + 2.0 * sx(i, j)) / iime1(j)
                 sx(i, j) = sx(i, j) + s1
             Next i
 
             For i = 1 To np1
 
                 j = jme1(i, jc)
-                sfact2(i) = sfact2(i) + s2 * (s2 + 2.0 * wx(i, j)) / iime11(j)
+                hsum2(i) = hsum2(i) + s2 * (s2 + 2.0 * wx(i, j)) / iime11(j)
                 wx(i, j) = wx(i, j) + s2
             Next i
         Loop
@@ -1831,8 +1825,8 @@ Module StatLib
         '   p1    : One-sided probability
         '   p2    : Two-sided probability
         Dim i, j, k, l, m, nn, nt, mj, nc, nf, nsz, nw, np, npq As Integer
-        Dim j0, j1, j2, je, m1, nuu, kx As Integer
-        Dim s, sv, s1, t, bai, p3 As Double
+        Dim j0, j1, j2, je, m1, kx As Integer
+        Dim s, sv, s1, t, bai, cnt As Double
         Dim nni(), nnj(), nk(), nci(), nfj() As Integer
         Dim ime1(), ijme1(), ima(), ime2(), ijme2(), imb() As Integer
         Dim nx(), vx(), sx(), svx(), sy(), svy(), wc() As Double
@@ -1962,7 +1956,6 @@ Module StatLib
             Call SortDblIX(wc, ima, 1, nw)
             Call UniMapIntIX(ime1, ima, nw, ijme1, np)
         Next j0
-        nc = nw
 
         'Second Part
         nsz = 1
@@ -2021,14 +2014,12 @@ Module StatLib
             Call SortDblIX(wc, imb, 1, nw)
             Call UniMapIntIX(ime2, imb, nw, ijme2, npq)
         Next j0
-        nf = nw
 
         'Probability
-        p3 = 0.0
+        cnt = 0.0
         ' First-part count i - 1 is paired with second-part count kx - 1 = nt - (i - 1), so
         ' together they place exactly nt items; nt = 5, i = 3 pairs count 2 with count 3.
-        nuu = nt - npq + 2
-        For i = nuu To np
+        For i = nt - npq + 2 To np
             kx = nt - i + 2
             For j = ijme1(i - 1) + 1 To ijme1(i)
                 j1 = ima(j)
@@ -2039,16 +2030,16 @@ Module StatLib
                     If svx(j1) + svy(j2) > s Then
                         Exit For
                     End If
-                    p3 = p3 + sx(j1) * sy(j2)
+                    cnt = cnt + sx(j1) * sy(j2)
                 Next k
             Next j
         Next i
         ' Above half the total, p1 is capped at 0.5 and p2 at 1.
-        If p3 > bai Then
+        If cnt > bai Then
             p1 = 0.5
             p2 = 1.0
         Else
-            p1 = p3 / t
+            p1 = cnt / t
             p2 = p1 * 2.0
         End If
     End Sub
@@ -2213,7 +2204,7 @@ Module StatLib
         Dim fngf, s, sp0, sn0, bai, n2 As Double
         Dim i, j, m, n, m2, nk As Integer
         Dim c(), b(), a() As Double
-        Dim temp() As Double
+        Dim rk() As Double
 
         p1 = 0.0
 
@@ -2258,15 +2249,15 @@ Module StatLib
         End If
 
         'Ranking
-        ReDim temp(m)
-        Call rank(a, m, eps, temp)
+        ReDim rk(m)
+        Call rank(a, m, eps, rk)
         sp0 = 0.0
         sn0 = 0.0
         For i = 1 To m
             If b(i) > 0.0 Then
-                sp0 = sp0 + temp(i)
+                sp0 = sp0 + rk(i)
             Else
-                sn0 = sn0 + temp(i)
+                sn0 = sn0 + rk(i)
             End If
         Next i
         If sp0 < sn0 Then
@@ -2275,25 +2266,25 @@ Module StatLib
             s = sn0
         End If
 
-        Call SortDbl(temp, 1, m)
+        Call SortDbl(rk, 1, m)
 
         ' Ranks are doubled so tied midranks become integers; n is the doubled smaller rank sum.
         n = Convert.ToInt32(Fix(s * 2.0 + 0.5))
 
         ReDim c(n)
 
-        m2 = Convert.ToInt32(Fix(temp(1) * 2.0 + 0.5))
+        m2 = Convert.ToInt32(Fix(rk(1) * 2.0 + 0.5))
         c(0) = 1.0
         c(m2) = 1.0
 
         For i = 2 To m
 
-            If temp(i) > s Then
+            If rk(i) > s Then
 
                 Exit For
             End If
 
-            nk = Convert.ToInt32(Fix(temp(i) * 2.0 + 0.5))
+            nk = Convert.ToInt32(Fix(rk(i) * 2.0 + 0.5))
             ' m2 now tracks the largest reachable doubled sum, capped at n; its earlier use as the
             ' positive count is over.
             m2 = m2 + nk
@@ -2347,7 +2338,7 @@ Module StatLib
         '    pz    : probability (t-test)
         '    gz    : judge (t-test)
 
-        Dim za, zb, za1 As Double
+        Dim se1, se2, dfw As Double
         Dim n, n1, n2 As Integer
         Dim xm1, xm2, sd1, sd2 As Double
 
@@ -2365,8 +2356,8 @@ Module StatLib
         End If
 
         'Average & Deviation
-        Call MeanSD(a, na, xm1, sd1, za)
-        Call MeanSD(b, nb, xm2, sd2, zb)
+        Call MeanSD(a, na, xm1, sd1, se1)
+        Call MeanSD(b, nb, xm2, sd2, se2)
 
         'F-test
         Call fcp(na, nb, sd1, sd2, n1, n2, f, pf)
@@ -2379,7 +2370,7 @@ Module StatLib
         Else
 
             'Aspin-Welch's t-test
-            Call awcp(na, nb, xm1, xm2, sd1, sd2, za1, z, pz)
+            Call awcp(na, nb, xm1, xm2, sd1, sd2, dfw, z, pz)
         End If
 
         Call judgeq(pz, gz)
@@ -2409,7 +2400,7 @@ Module StatLib
 
         Dim eps As Double
         Dim n, n1, n2 As Integer
-        Dim xm1, xm2, d1, d2, sd1, sd2 As Double
+        Dim xm1, xm2, se1, se2, sd1, sd2 As Double
         Dim wxa, wxb, wq, wp As Double
         Dim wg As String = ""
 
@@ -2427,8 +2418,8 @@ Module StatLib
         End If
 
         'Average & Deviation
-        Call MeanSD(a, na, xm1, sd1, d1)
-        Call MeanSD(b, nb, xm2, sd2, d2)
+        Call MeanSD(a, na, xm1, sd1, se1)
+        Call MeanSD(b, nb, xm2, sd2, se2)
 
         'F-test
         Call fcp(na, nb, sd1, sd2, n1, n2, f, pf)
@@ -2463,7 +2454,7 @@ Module StatLib
         '   p      : probability
 
         Dim n, i, j As Integer
-        Dim dens, gs, x2b, tj As Double
+        Dim gs, dens, tj As Double
         Dim rsi() As Double
         Dim csj() As Double
 
@@ -2503,14 +2494,13 @@ Module StatLib
                 ' Expected count under independence: row total times column total over the grand
                 ' total.
                 tj = rsi(i) * csj(j) / gs
-                dens = (d(i, j) - tj) ^ 2.0
-                x2 = x2 + dens / tj
+                x2 = x2 + (d(i, j) - tj) ^ 2.0 / tj
             Next j
         Next i
 
         n = (ni - 1) * (nj - 1)
 
-        Call x2q(n, x2, p, x2b)
+        Call x2q(n, x2, p, dens)
     End Sub
 
     ''' <summary>
@@ -2532,7 +2522,7 @@ Module StatLib
         '   pc     : Collect probability
 
         Dim n, i, j As Integer
-        Dim gs, x2b, tj, dex As Double
+        Dim gs, dens, tj, dex As Double
         Dim rsi() As Double
         Dim csj() As Double
 
@@ -2587,8 +2577,8 @@ Module StatLib
 
         n = (ni - 1) * (nj - 1)
 
-        Call x2q(n, x2, p, x2b)
-        Call x2q(n, x2c, pc, x2b)
+        Call x2q(n, x2, p, dens)
+        Call x2q(n, x2c, pc, dens)
     End Sub
 
     ''' <summary>
@@ -2608,7 +2598,7 @@ Module StatLib
         '   p     : probability
         '   g     : Judge
 
-        Dim za, zb As Double
+        Dim se1, se2 As Double
         Dim n1, n2 As Integer
         Dim xm1, xm2, sd1, sd2 As Double
 
@@ -2623,8 +2613,8 @@ Module StatLib
         End If
 
         'Average & Deviation
-        Call MeanSD(a, na, xm1, sd1, za)
-        Call MeanSD(b, nb, xm2, sd2, zb)
+        Call MeanSD(a, na, xm1, sd1, se1)
+        Call MeanSD(b, nb, xm2, sd2, se2)
 
         'F-test
         Call fcp(na, nb, sd1, sd2, n1, n2, f, p)
@@ -2647,7 +2637,7 @@ Module StatLib
         '   p     : probability
         '   g     : judge
 
-        Dim za, zb As Double
+        Dim se1, se2 As Double
         Dim n As Integer
         Dim xm1, xm2, sd1, sd2 As Double
 
@@ -2662,8 +2652,8 @@ Module StatLib
         End If
 
         'Average & Deviation
-        Call MeanSD(a, na, xm1, sd1, za)
-        Call MeanSD(b, nb, xm2, sd2, zb)
+        Call MeanSD(a, na, xm1, sd1, se1)
+        Call MeanSD(b, nb, xm2, sd2, se2)
 
         Call tcp(na, nb, xm1, xm2, sd1, sd2, n, z, p)
         p = p * 2.0
@@ -2692,7 +2682,6 @@ Module StatLib
         Dim i, j, k, mn As Integer
         Dim rs, del2, di, ds As Double
         Dim x(), y() As Double
-        Dim nd As Integer
         Dim dx As Double
 
         'Initialization
@@ -2718,9 +2707,8 @@ Module StatLib
             Exit Sub
         End If
 
-        nd = mn
-        ReDim x(nd)
-        ReDim y(nd)
+        ReDim x(mn)
+        ReDim y(mn)
         k = 0
         For i = 1 To m
             For j = 1 To nn(i)
@@ -2730,7 +2718,7 @@ Module StatLib
         Next i
 
         'Rank
-        Call rank(x, nd, eps, y)
+        Call rank(x, mn, eps, y)
 
         'Ties
         rs = 0.0
@@ -3564,7 +3552,7 @@ Module StatLib
     ''' </summary>
     Public Function lpfact(ByRef fact As Integer, ByRef nfact As Integer) As Double
         'Logarithm of Partial Factorial
-        Dim xf, lf, s As Double
+        Dim xf, s As Double
         Dim i, nmin As Integer
 
         If fact < 1 OrElse nfact < 1 Then
@@ -3581,8 +3569,7 @@ Module StatLib
         s = Log(xf)
         For i = 2 To nmin
             xf = xf - 1.0
-            lf = Log(xf)
-            s = s + lf
+            s = s + Log(xf)
         Next i
 
         Return s
