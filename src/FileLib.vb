@@ -36,25 +36,25 @@ Public Module FileLib
     ''' 7. An unknown type or no root gives 9, and an exception gives -1.
     ''' </summary>
     Public Function CheckDrive(DriveName As String) As Integer
-        Dim GetDriveTypeStr As String
+        Dim DriveRoot As String
         Dim RetCode As Integer
 
         Try
-            GetDriveTypeStr = System.IO.Path.GetPathRoot(DriveName).ToUpper()
+            DriveRoot = System.IO.Path.GetPathRoot(DriveName).ToUpper()
 
             ' GetPathRoot("C:") gives "C:", but GetDriveType needs "C:\".
-            If Not GetDriveTypeStr.EndsWith(IO.Path.DirectorySeparatorChar) Then
-                GetDriveTypeStr = GetDriveTypeStr & IO.Path.DirectorySeparatorChar
+            If Not DriveRoot.EndsWith(IO.Path.DirectorySeparatorChar) Then
+                DriveRoot = DriveRoot & IO.Path.DirectorySeparatorChar
             End If
 
-            RetCode = GetDriveType(GetDriveTypeStr)
+            RetCode = GetDriveType(DriveRoot)
 
             Select Case (RetCode)
                 Case DRIVE_REMOVABLE, DRIVE_FIXED, DRIVE_REMOTE, DRIVE_CDROM, DRIVE_RAMDISK
 
                     ' The drive type alone does not show that the root is reachable, so the root
                     ' is also tested.
-                    If System.IO.Directory.Exists(GetDriveTypeStr) Then
+                    If System.IO.Directory.Exists(DriveRoot) Then
 
                         Select Case (RetCode)
 
@@ -388,10 +388,7 @@ Public Module FileLib
         End If
 
         Try
-            Dim WdCard As String
-            WdCard = WildCard
-
-            Count = System.IO.Directory.GetFiles(FolderName, WdCard).Length
+            Count = System.IO.Directory.GetFiles(FolderName, WildCard).Length
 
             If Count < 1 Then
                 GetFileListWC = 0
@@ -401,7 +398,7 @@ Public Module FileLib
             ReDim List(Count)
             NumCur = 1
 
-            For Each ACurName As String In System.IO.Directory.GetFiles(FolderName, WdCard)
+            For Each ACurName As String In System.IO.Directory.GetFiles(FolderName, WildCard)
                 List(NumCur) = ACurName
                 NumCur = NumCur + 1
             Next
