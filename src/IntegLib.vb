@@ -29,7 +29,6 @@ Module IntegLib
     Public laupt(nlau), lauwt(nlau) As Double
 
     ' local value
-    Private Const one As Double = 1.0
     Private Const half As Double = 0.5
     Private Const eps0 As Double = 1.0E-32
     ''' <summary>
@@ -43,13 +42,13 @@ Module IntegLib
         ' this procedure calculate data points and weights for defint().
         ' they are not changed during the program, so save and use them for defint().
         '
-        Dim log2E As Double = 0.0078125
-        Dim xp, xm, expP1, expM1, sp, sm, u, epu, eq2mu, trans As Double
+        Dim tstep As Double = 0.0078125
+        Dim xp, xm, expP1, sp, sm, u, epu, eq2mu, trans As Double
         Dim i As Integer
 
         ' The step in t is 2^-7 = 0.0078125, so after i steps xp = e^(i/128), and sp, sm are cosh
         ' t and sinh t. The last node, i = 608, sits at t = 4.75.
-        expP1 = Exp(log2E)
+        expP1 = Exp(tstep)
         ' u is pi/2.
         u = 2.0 * Atan(1.0)
         defpt(0, 1) = 0.0
@@ -95,8 +94,8 @@ Module IntegLib
         'output : v : the approximate of integrals
         '------------------------------------------------------------------------------
 
-        Dim m, ichoice, itern, ilow, iup, iilow, iiup As Integer
-        Dim hold, hstep, ba2, abpa2, abma2, sum, reltol, errtol, aerrl, aerru, fcl, fcu As Double
+        Dim m, ichoice, itern, istep, iup, iilow, iiup As Integer
+        Dim hold, hstep, ba2, abpa2, abma2, sum, abtol, errtol, aerrl, aerru, fcl, fcu As Double
 
         ' data points and weight for defpt(i,1) and defwt(i) are set at fiab()
         If l < 1 Or l > 2 Then
@@ -116,20 +115,20 @@ Module IntegLib
         aerrl = 0.0
         aerru = 0.0
         If Abs(eps) >= eps0 Then
-            reltol = Abs(eps)
+            abtol = Abs(eps)
         Else
-            reltol = eps0
+            abtol = eps0
         End If
         ' Successive levels are compared against 0.2 times the square root of the tolerance; eps =
         ' 1e-10 gives errtol = 2e-6.
-        errtol = 0.2 * Sqrt(reltol)
+        errtol = 0.2 * Sqrt(abtol)
         ' refer to [Davis & Rabinowitz 1967] about "three point rule of theory"
         ' and "convergence rate".
         hstep = half
         ' The coarsest pass takes every 64th node, a spacing of 64/128 = 0.5 in t, which matches
         ' hstep. Six halvings reach spacing 1, that is every node.
         ichoice = 64
-        ilow = ichoice
+        istep = ichoice
         ' if "sum" varies more frequently than level, then itern = 1.
         ' if level varies more frequently than "sum", then itern = 2.
         itern = 0
@@ -147,17 +146,17 @@ Module IntegLib
         ' be smaller than 11 both. defint() tests m <= 6 for reaching the convergence at
         ' level <= 6.
         '
-        For m = ichoice To ndef Step ilow
-            ' Each side stops sampling after two consecutive weighted terms no larger than reltol.
+        For m = ichoice To ndef Step istep
+            ' Each side stops sampling after two consecutive weighted terms no larger than abtol.
             ' The index one step before that bounds the later levels for that side.
             If itern <= 1 Then
                 fcu = func(defpt(m, l) * ba2 + abpa2) * defwt(m)
                 neval = neval + 1
                 sum += fcu
-                If Abs(fcu) <= reltol Then
+                If Abs(fcu) <= abtol Then
                     itern += 1
                     If itern >= 2 Then
-                        iilow = m - ilow
+                        iilow = m - istep
                     End If
                 Else
                     itern = 0
@@ -167,10 +166,10 @@ Module IntegLib
                 fcl = func(abma2 - defpt(m, l) * ba2) * defwt(m)
                 neval = neval + 1
                 sum += fcl
-                If Abs(fcl) <= reltol Then
+                If Abs(fcl) <= abtol Then
                     iup += 1
                     If iup >= 2 Then
-                        iiup = m - ilow
+                        iiup = m - istep
                     End If
                 Else
                     iup = 0
@@ -200,16 +199,16 @@ Module IntegLib
         ' go to next level
         For itern = 1 To 6
             sum = 0.0
-            ilow = ichoice
+            istep = ichoice
             ichoice = ichoice \ 2
             ' Starting at the new spacing and stepping by the old one visits only nodes not summed
             ' before. Their earlier contribution is carried in hold.
-            For m = ichoice To iilow Step ilow
+            For m = ichoice To iilow Step istep
                 sum += func(defpt(m, l) * ba2 + abpa2) * defwt(m)
                 neval = neval + 1
             Next
 
-            For m = ichoice To iiup Step ilow
+            For m = ichoice To iiup Step istep
                 sum += func(abma2 - defpt(m, l) * ba2) * defwt(m)
                 neval = neval + 1
             Next
@@ -236,12 +235,12 @@ Module IntegLib
         ' this procedure calculate data points and weights for dehint(),
         ' they are not changed during the program, so save and use them for dehint().
 
-        Dim log2E As Double = 0.0078125
+        Dim tstep As Double = 0.0078125
         Dim expP1, xp, xm, sp, sm As Double
         Dim j As Integer
 
         ' Same t step as fiab, 2^-7; j = 640 reaches t = 5.
-        expP1 = Exp(log2E)
+        expP1 = Exp(tstep)
 
         ' dehpp(j,i), dehwp(j,i) : data points and weights on the upper side
         ' dehpm(j,i), dehwm(j,i) : data points and weights on the lower side
@@ -254,7 +253,7 @@ Module IntegLib
             xm = 1.0 / xp
             ' Form 1 maps t to exp(t/2 - e^-t) above and exp(-t/2 - e^t) below. Each weight is the
             ' derivative of its point with respect to t.
-            sm = 0.5 * log2E * j
+            sm = 0.5 * tstep * j
             sp = sm - xm
             sm = -sm - xp
             dehpp(j, 1) = Exp(sp)
@@ -272,7 +271,7 @@ Module IntegLib
             xm = 1.0 / xp
             ' Form 2 maps t to exp(t - e^-t) and exp(-t - e^t); at t = 0 the point is e^-1 with
             ' weight 2 e^-1.
-            sp = log2E * j
+            sp = tstep * j
             sm = -sp
             sp -= xm
             sm -= xp
@@ -316,9 +315,9 @@ Module IntegLib
         ' consantants eps0 : eps0 needed to prevent errtol from being zero.
         '-------------------------------------------------------------------------
 
-        Dim level, m, mhold, mlow, mup, ilow, iup As Integer
+        Dim level, m, mhold, mlow, mstep, ilow, iup As Integer
         Dim irange, mcheck As Integer
-        Dim errll, errlu, aerrl, hstep, fcup, fclow, abtol, sum, hold As Double
+        Dim errll, errlu, errtol, hstep, fcup, fclow, abtol, sum, hold As Double
 
         errll = 0.0
         errlu = 0.0
@@ -327,11 +326,11 @@ Module IntegLib
         Else
             abtol = eps0
         End If
-        aerrl = 0.2 * Sqrt(abtol)
-        hstep = 0.5
+        errtol = 0.2 * Sqrt(abtol)
+        hstep = half
         ' The coarsest pass uses every 64th node, as in defint.
         mhold = 64
-        mup = mhold
+        mstep = mhold
         ' Each call starts the count at zero. The nested integrals call dehint from inside func,
         ' which resets it too.
         neval = 0
@@ -344,7 +343,7 @@ Module IntegLib
             mlow = 0
             ' The upper-side sum restarts for each form, so only the chosen form's terms remain.
             sum = 0.0
-            For m = mhold To ndeh Step mup
+            For m = mhold To ndeh Step mstep
                 If iup <= 1 Then
                     fcup = func(dehpp(m, irange) + a) * dehwp(m, irange)
                     neval += 1
@@ -352,7 +351,7 @@ Module IntegLib
                     If Abs(fcup) <= abtol Then
                         iup += 1
                         If iup >= 2 Then
-                            mcheck = m - mup
+                            mcheck = m - mstep
                             Exit For
                         End If
                     Else
@@ -368,7 +367,7 @@ Module IntegLib
         Next
         iform = irange
         ' The lower side is sampled only with the chosen form.
-        For m = mhold To ndeh Step mup
+        For m = mhold To ndeh Step mstep
             If ilow <= 1 Then
                 fclow = func(dehpm(m, irange) + a) * dehwm(m, irange)
                 neval += 1
@@ -376,7 +375,7 @@ Module IntegLib
                 If Abs(fclow) <= abtol Then
                     ilow += 1
                     If ilow >= 2 Then
-                        mlow = m - mup
+                        mlow = m - mstep
                         Exit For
                     End If
                 Else
@@ -396,29 +395,29 @@ Module IntegLib
             mcheck = ndeh
             errlu = 0.2 * Sqrt(Abs(fcup))
         End If
-        aerrl = MaxD(aerrl, errll, errlu)     ' target value
+        errtol = MaxD(errtol, errll, errlu)     ' target value
 
         ' No interval scaling is needed, since the points are only shifted by a.
         hold = hstep * sum
         For level = 1 To 6
             sum = 0.0
-            mup = mhold
+            mstep = mhold
             mhold = mhold \ 2
             ' As in defint, each level adds only the nodes between those already summed.
-            For m = mhold To mlow Step mup
+            For m = mhold To mlow Step mstep
                 sum += func(dehpm(m, irange) + a) * dehwm(m, irange)
                 neval += 1
             Next
-            For m = mhold To mcheck Step mup
+            For m = mhold To mcheck Step mstep
                 sum += func(dehpp(m, irange) + a) * dehwp(m, irange)
                 neval += 1
             Next
             ' sum is Riemann Integral
             sum = half * (hold + hstep * sum)
-            If Abs(sum - hold) < aerrl Then
+            If Abs(sum - hold) < errtol Then
                 Exit For
             End If
-            hstep *= 0.5
+            hstep *= half
             hold = sum
         Next
         v = sum
@@ -458,21 +457,21 @@ Module IntegLib
         h2a2 = a2
         h2eps = eps
         h2func = func
-        Dim x As New IntegFunc
-        fn = AddressOf x.deh2int_func1
+        Dim integrand As New IntegFunc
+        fn = AddressOf integrand.deh2int_func1
         dehint(fn, a1, eps, v)
     End Sub
 
     '------------------------------------------------------------------------------
     Function f1deh2int(ByVal x As Double) As Double
         ' input\output : not allowed to use
-        ' used in deh2integ
+        ' used in deh2int
         ' x is the point of integral.
         '------------------------------------------------------------------------------
         Dim fn As IntegDelegate
         h2x1 = x
-        Dim xx As New IntegFunc
-        fn = AddressOf xx.deh2int_func2
+        Dim integrand As New IntegFunc
+        fn = AddressOf integrand.deh2int_func2
         ' Passing the function name ByRef stores the inner integral directly as this function's
         ' result.
         dehint(fn, h2a2, h2eps, f1deh2int)
@@ -481,7 +480,7 @@ Module IntegLib
     '------------------------------------------------------------------------------
     Function f2deh2int(ByVal x As Double) As Double
         ' input\output : not allowed to use
-        ' used in deh2integ
+        ' used in deh2int
         ' x is the point of integral.
         '------------------------------------------------------------------------------
         h2x2 = x
@@ -503,42 +502,42 @@ Module IntegLib
         h3a3 = a3
         h3eps = eps
         h3func = func
-        Dim x As New IntegFunc
-        fn = AddressOf x.deh3int_func1
+        Dim integrand As New IntegFunc
+        fn = AddressOf integrand.deh3int_func1
         dehint(fn, a1, eps, v)
     End Sub
 
     '------------------------------------------------------------------------------
     Function f1deh3int(ByVal x As Double) As Double
         ' input\output : not allowed to use
-        ' used in deh3integ
+        ' used in deh3int
         ' x is the point of integral.
         '------------------------------------------------------------------------------
         Dim fn As IntegDelegate
         h3x1 = x
-        Dim xx As New IntegFunc
-        fn = AddressOf xx.deh3int_func2
+        Dim integrand As New IntegFunc
+        fn = AddressOf integrand.deh3int_func2
         dehint(fn, h3a2, h3eps, f1deh3int)
     End Function
 
     '------------------------------------------------------------------------------
     Function f2deh3int(ByVal x As Double) As Double
         ' input\output : not allowed to use
-        ' used in deh3integ
+        ' used in deh3int
         ' x is the point of integral.
         '------------------------------------------------------------------------------
 
         Dim fn As IntegDelegate
         h3x2 = x
-        Dim xx As New IntegFunc
-        fn = AddressOf xx.deh3int_func3
+        Dim integrand As New IntegFunc
+        fn = AddressOf integrand.deh3int_func3
         dehint(fn, h3a3, h3eps, f2deh3int)
     End Function
 
     '------------------------------------------------------------------------------
     Function f3deh3int(ByVal x As Double) As Double
         ' input\output : not allowed to use
-        ' used in deh3integ
+        ' used in deh3int
         ' x is the point of integral.
         '------------------------------------------------------------------------------
         h3x3 = x
@@ -593,7 +592,7 @@ Module IntegLib
         ' nlau must be (a power of 2) + 1.
         '---------------------------------------------
 
-        Dim int1, jj, int2, int3, kk, ll, jjmax, nm1, nf As Integer
+        Dim int1, int2, int3, kk, ll, jjmax, nm1, nf As Integer
         Dim h, sum0, vold, vnew As Double
         nm1 = nlau - 1
         ll = nm1

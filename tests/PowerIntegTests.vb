@@ -92,7 +92,7 @@ Public Class PowerIntegTests
 
     ' Integral of sin over [0, pi] = 2.
     <Fact>
-    Public Sub GaussLegendre257()
+    Public Sub TransformedRuleOn257Points()
         Dim v As Double
         IntegLib.lauint(Function(x) Math.Sin(x), 0.0, Math.PI, 0.0000000001, v)
         Assert.Equal(2.0, v, 0.000001)
